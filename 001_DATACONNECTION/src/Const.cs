@@ -1,5 +1,4 @@
 using System;
-using PCUGLIB;
 
 namespace DATACONNECTION
 {
@@ -19,6 +18,9 @@ namespace DATACONNECTION
         public const string ID_MEMORY = "MEM";
         public const string MEMORY_COUNT = "=MEM|COUNT";
         public const string UNLOCK = "!BPSLC";
+        public const string GET_CONFIG_SECRET = "?GETCONFIGSECRET";
+        public const string GET_CONFIG_FLUID = "?GETCONFIGFLUID";
+        public const string GET_OFFSETCOMP = "?GETOFFSETCOMP";
 
         /// <summary>
         /// Each getter builds a new array, so a caller can change its copy without affecting later
@@ -42,6 +44,22 @@ namespace DATACONNECTION
             // 2 must handle null.
             get { return new string[] { ID_MEMORY, "=MEM|DATA", null }; }
         }
+    }
+    // The eight steps of the config download, one share of the progress bar each.
+    static class StateConfig
+    {
+        public const int SECRET = 1;
+        public const int FLUID = 1;
+        public const int LENS_COMP_XM = 1;
+        public const int LENS_COMP_XL = 1;
+        public const int LENS_COMP_XH = 1;
+        public const int LENS_COMP_YM = 1;
+        public const int LENS_COMP_YL = 1;
+        public const int LENS_COMP_YH = 1;
+    }
+    static class ConstantValue
+    {
+        public const int PERCENT_100 = 100;
     }
     //PCUGLIB腔丬?
     static class FsmPCUGConst
@@ -99,7 +117,7 @@ namespace DATACONNECTION
         public const string ROM_FILE_FILTER             = "mot Files (*.mot;*.MOT)|*.mot;*.MOT";  // 跤諳ㄛщ腔跡宒怀懅
 
         // 俴跡陔崝
-        public static bool GetSectorInformation(Int32 sectorNumber, out PCUGLIB.Pcug.StSectorInformation sectorInfo)
+        public static bool GetSectorInformation(Int32 sectorNumber, out Pcug.StSectorInformation sectorInfo)
         {
             // Set before the range check so the out value carries the requested number even when
             // the check fails.

@@ -3,7 +3,6 @@ using Microsoft.Win32;
 using System.Windows;
 using System.Drawing;
 using System.Windows.Forms;
-using UsbFsm12Server;
 using System.Collections.Generic;
 
 

@@ -56,6 +56,12 @@ namespace DATACONNECTION
 		public static byte[] LensCompYMBytBuf;
 		public static byte[] LensCompYLBytBuf;
 		public static byte[] LensCompYHBytBuf;
+		// Axis and range of the lens compensation blocks, as ?SETOFFSETCOMP|X|0 writes them.
+		public const string X = "X";
+		public const string Y = "Y";
+		public const string LensCompM = "0";
+		public const string LensCompL = "1";
+		public const string LensCompH = "2";
 		#endregion
 		
 		#region Get Information

@@ -134,6 +134,11 @@ namespace DATACONNECTION
                 return answer;
         }
 
+        public static string MESSAGE_TITLE
+        {
+            get { return APPLICATION_BASE_NAME; }
+        }
+
         public static string APPLICATION_NAME_WITH_VERSION
         {
             get

@@ -2,7 +2,6 @@ using System;
 using System.Collections;
 using System.Text;
 using System.Windows.Forms;
-using Fsm12Lib;
 using System.Threading;
 
 namespace DATACONNECTION

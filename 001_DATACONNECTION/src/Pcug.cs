@@ -1,7 +1,6 @@
 using System;
 using System.IO;
 using System.Collections;
-using Fsm12Lib;
 using System.Globalization;
 
 namespace DATACONNECTION
@@ -677,5 +676,24 @@ namespace DATACONNECTION
 
         #endregion
 
+        /// <summary>
+        /// true makes blank (0xFF) 4 MB write and read images; false drops them.
+        /// </summary>
+        private void EnableROMBuffer(bool enable)
+        {
+            WriteROMData = null;
+            ReadROMData = null;
+            if (!enable)
+            {
+                return;
+            }
+            WriteROMData = new byte[0x00400000];
+            ReadROMData = new byte[0x00400000];
+            for (int i = 0; i < WriteROMData.Length; i++)
+            {
+                WriteROMData[i] = byte.MaxValue;
+                ReadROMData[i] = byte.MaxValue;
+            }
+        }
     }
 }

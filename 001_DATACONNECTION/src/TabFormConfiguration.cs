@@ -1,6 +1,5 @@
 using System;
 using System.Windows.Forms;
-using UsbFsm12Server;
 
 namespace DATACONNECTION
 {

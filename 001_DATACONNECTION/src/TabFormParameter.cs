@@ -365,7 +365,7 @@ namespace DATACONNECTION
                     btnExcelAll.Enabled = false;
                     btnUploadAll.Enabled = false;
                 }
-                else if (CurrentConfig.userType_ != CurrentConfig.EnUserType.USER_ADMIN)
+                else if (CurrentConfig.userType_ != CurrentConfig.EnUserType.USER_AGENT)
                 {
                     if (!FsmParam.ConfigCheck())
                     {
@@ -528,14 +528,14 @@ namespace DATACONNECTION
             // failed step, so a partial download never stays in FsmParam.
             FsmParam.ResetConfig();
 
-            if (!SetBytBuf(FsmCmd.GET_CONFIG_SECRET, ref FsmParam.SecretBytBuf, 1024))
+            if (!SetBytBuf(FsmCommand.GET_CONFIG_SECRET, ref FsmParam.SecretBytBuf, 1024))
             {
                 e.Result = true;
                 return;
             }
             this.Invoke(new Action<int>(ProgressBarUpdate), (++i) * InvokeValue);
 
-            if (!SetBytBuf(FsmCmd.GET_CONFIG_FLUID, ref FsmParam.FluidBytBuf, 1024))
+            if (!SetBytBuf(FsmCommand.GET_CONFIG_FLUID, ref FsmParam.FluidBytBuf, 1024))
             {
                 e.Result = true;
                 return;
@@ -543,7 +543,7 @@ namespace DATACONNECTION
             this.Invoke(new Action<int>(ProgressBarUpdate), (++i) * InvokeValue);
 
             // 렌즈얼라이먼트
-            string w = FsmCmd.GET_OFFSETCOMP;
+            string w = FsmCommand.GET_OFFSETCOMP;
             // The command is GET_OFFSETCOMP, axis and range joined by "|". Blocks are fetched in
             // the order X then Y, and M, L, H within each axis.
             if (!SetBytBuf(w + "|" + FsmParam.X + "|" + FsmParam.LensCompM, ref FsmParam.LensCompXMBytBuf, 10240))

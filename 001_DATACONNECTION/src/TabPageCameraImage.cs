@@ -6,7 +6,6 @@ using System.Drawing.Imaging;
 using System.IO;
 using System.Security;
 using System.Windows.Forms;
-using UsbFsm12Server;
 
 namespace DATACONNECTION
 {

@@ -1,7 +1,6 @@
 using System;
 using System.Drawing;
 using System.Threading;
-using UsbFsm12Server;
 using System.Windows.Forms;
 using System.ComponentModel;
 

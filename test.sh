@@ -1,0 +1,18 @@
+#!/usr/bin/env bash
+# Builds everything and runs all tests under Mono (and Xvfb where no display is set).
+# Ends with a line "N passed, N failed".
+set -u
+cd "$(dirname "$0")"
+dotnet build DataConnection.slnx -nologo -v q -clp:ErrorsOnly || { echo "0 passed, 1 failed"; exit 1; }
+runner="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
+xvfb=""
+[ -n "${DISPLAY:-}" ] || xvfb="xvfb-run -a -s -screen\ 0\ 1280x1024x24"
+out=$(mktemp)
+eval $xvfb mono "\"$runner\"" tests/DataConnection.Tests/bin/Debug/net48/DataConnection.Tests.dll \
+    tests/Part.Tests/bin/Debug/net48/Part.Tests.dll -parallel none -noappdomain 2>&1 | tee "$out"
+read -r total errors failed skipped < <(awk '/GRAND TOTAL:/ {print $3, $4, $5, $6}' "$out")
+rm -f "$out"
+if [ -z "${total:-}" ]; then echo "0 passed, 1 failed"; exit 1; fi
+failed=$((failed + errors))
+echo "$((total - failed - skipped)) passed, $failed failed"
+[ "$failed" -eq 0 ]

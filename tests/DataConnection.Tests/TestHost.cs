@@ -1,0 +1,105 @@
+using System;
+using System.IO;
+using System.Threading;
+using System.Windows.Forms;
+using Xunit;
+
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
+namespace DATACONNECTION.Tests
+{
+    /// <summary>
+    /// One working folder and one UI thread for the whole run, as the program has them: the
+    /// program's forms are made and driven on that thread, and the test thread waits on them.
+    /// </summary>
+    static class TestHost
+    {
+        private static Control context_;
+
+        static TestHost()
+        {
+            string folder = Path.Combine(Path.GetTempPath(), "dc-tests-" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(folder);
+            Environment.CurrentDirectory = folder;
+            string definition = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "definition.xml");
+            if (File.Exists(definition))
+                File.Copy(definition, XMLTag.FILE_NAME, true);
+
+            ManualResetEvent ready = new ManualResetEvent(false);
+            Thread thread = new Thread(() =>
+            {
+                context_ = new Control();
+                context_.CreateControl();
+                ready.Set();
+                Application.Run();
+            });
+            thread.SetApartmentState(ApartmentState.STA);
+            thread.IsBackground = true;
+            thread.Start();
+            ready.WaitOne();
+        }
+
+        /// <summary>Runs on the UI thread and waits for the result.</summary>
+        public static T Ui<T>(Func<T> work)
+        {
+            return (T)context_.Invoke(work);
+        }
+
+        public static void Ui(Action work)
+        {
+            context_.Invoke(work);
+        }
+
+        /// <summary>Starts work on the UI thread without waiting, for work that opens a modal window.</summary>
+        public static void Post(Action work)
+        {
+            context_.BeginInvoke(work);
+        }
+
+        /// <summary>Polls the condition (on the UI thread) until it holds or the time is up.</summary>
+        public static bool WaitFor(Func<bool> condition, int milliseconds = 15000)
+        {
+            DateTime end = DateTime.Now.AddMilliseconds(milliseconds);
+            while (DateTime.Now < end)
+            {
+                if (Ui(condition))
+                    return true;
+                Thread.Sleep(50);
+            }
+            return false;
+        }
+
+        /// <summary>
+        /// Waits for a modal window (a message box or a dialog) other than the given ones to open,
+        /// closes it with the given result and returns its text; null when none opened.
+        /// </summary>
+        public static string CloseModal(DialogResult result = DialogResult.OK, int milliseconds = 15000)
+        {
+            Form found = null;
+            WaitFor(() =>
+            {
+                foreach (Form form in Application.OpenForms)
+                    if (form.Modal && form.Visible)
+                        found = form;
+                return found != null;
+            }, milliseconds);
+            if (found == null)
+                return null;
+            return Ui(() =>
+            {
+                string text = found.Text + "\n" + MessageText(found);
+                found.DialogResult = result;
+                found.Close();
+                return text;
+            });
+        }
+
+        // A message box keeps its message in a field of its own; other windows have none.
+        private static string MessageText(Form form)
+        {
+            System.Reflection.FieldInfo field = form.GetType().GetField("msgbox_text",
+                System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance);
+            return field == null ? "" : (string)field.GetValue(form);
+        }
+    }
+}
