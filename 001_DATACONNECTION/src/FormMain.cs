@@ -78,6 +78,7 @@ namespace DATACONNECTION
             //タブ表示の追加
             AddMainPanelToTabPage(new TabFormMemory());
             AddMainPanelToTabPage(new TabFormParameter());
+            AddMainPanelToTabPage(new TabFormLiveVideo());
             TabFormUpgrade upgradeTab = new TabFormUpgrade(new DelSelectTab(this.SelectTab), new DelCloseMainForm(this.CloseForm));
             AddMainPanelToTabPage(upgradeTab);
 

@@ -191,6 +191,13 @@ namespace DATACONNECTION
 			t.progressStart +=new DelStartProgress(ProgressBarStart);
 			t.progressUpdate +=new DelReportProgress(ProgressBarUpdate);
 			t.progressEnd +=new DelEndProgress(ProgressBarEnd);
+			TabPageCameraImage i = new TabPageCameraImage();
+			CreateLinkForFormImage(i, FsmText.TAB_CAPTION_CAMERA_IMAGE);
+			i.SetModeNumberRange(1, 100);
+			TabWindow.TabPages.Add(i);
+			i.progressStart +=new DelStartProgress(ProgressBarStart);
+			i.progressUpdate +=new DelReportProgress(ProgressBarUpdate);
+			i.progressEnd +=new DelEndProgress(ProgressBarEnd);
 			// panelMain_Resize later resets Location to (0, 4) on every panel resize.
 			TabWindow.Location = DCVisual.Tab.ADJUST_LOCATION_SUB;
 		}
