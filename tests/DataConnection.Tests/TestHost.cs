@@ -21,15 +21,21 @@ namespace DATACONNECTION.Tests
             string folder = Path.Combine(Path.GetTempPath(), "dc-tests-" + Guid.NewGuid().ToString("N"));
             Directory.CreateDirectory(folder);
             Environment.CurrentDirectory = folder;
-            string definition = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "definition.xml");
+            // Mono's registry for the run, as start.sh seeds it: the Upgrade tab reads Common Startup.
+            Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Path.Combine(folder, "registry"));
+            Microsoft.Win32.Registry.LocalMachine.CreateSubKey(@"SOFTWARE\Microsoft\Windows\CurrentVersion\Explorer\User Shell Folders")
+                .SetValue("Common Startup", Directory.CreateDirectory(Path.Combine(folder, "Startup")).FullName);
+            string definition = Path.Combine(Path.GetDirectoryName(typeof(TestHost).Assembly.Location), "definition.xml");
             if (File.Exists(definition))
                 File.Copy(definition, XMLTag.FILE_NAME, true);
 
             ManualResetEvent ready = new ManualResetEvent(false);
+            // The thread must not touch TestHost's static fields while this constructor waits for it.
+            Control context = null;
             Thread thread = new Thread(() =>
             {
-                context_ = new Control();
-                context_.CreateControl();
+                context = new Control();
+                context.CreateControl();
                 ready.Set();
                 Application.Run();
             });
@@ -37,6 +43,27 @@ namespace DATACONNECTION.Tests
             thread.IsBackground = true;
             thread.Start();
             ready.WaitOne();
+            context_ = context;
+        }
+
+        private static FormMain main_;
+
+        /// <summary>
+        /// The program's main window, made and shown once for the run as Program does; the static
+        /// events of FsmUSBComm and the others stay bound to it.
+        /// </summary>
+        public static FormMain Main
+        {
+            get
+            {
+                if (main_ == null)
+                {
+                    Post(() => { FormMain main = new FormMain(); main.Show(); main_ = main; });
+                    if (!WaitFor(() => main_ != null, 60000))
+                        throw new InvalidOperationException("The main window did not open: " + CloseModal());
+                }
+                return main_;
+            }
         }
 
         /// <summary>Runs on the UI thread and waits for the result.</summary>
