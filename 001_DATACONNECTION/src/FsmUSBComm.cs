@@ -140,8 +140,10 @@ namespace DATACONNECTION
         public static void Initialize(IntPtr handle)
         {
             UsbServer_ = new UsbFsm12ServerClass(handle);
-            UsbServer.Attached += new EventHandler(Usb_Attached);
-            UsbServer.Detached += new System.EventHandler(Usb_Detached);
+            // The driver reports from its own thread; the timers and handlers belong to the window's.
+            Control owner = Control.FromHandle(handle);
+            UsbServer.Attached += (sender, e) => owner.BeginInvoke(new EventHandler(Usb_Attached), sender, e);
+            UsbServer.Detached += (sender, e) => owner.BeginInvoke(new EventHandler(Usb_Detached), sender, e);
             usbAttachTimer_.Interval = USB_ATTACH_WAIT_INTERVAL;
             usbAttachTimer_.Tick += new System.EventHandler(usbAttachTimer_Tick);
         }

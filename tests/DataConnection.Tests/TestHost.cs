@@ -21,15 +21,17 @@ namespace DATACONNECTION.Tests
             string folder = Path.Combine(Path.GetTempPath(), "dc-tests-" + Guid.NewGuid().ToString("N"));
             Directory.CreateDirectory(folder);
             Environment.CurrentDirectory = folder;
-            string definition = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "definition.xml");
+            string definition = Path.Combine(Path.GetDirectoryName(typeof(TestHost).Assembly.Location), "definition.xml");
             if (File.Exists(definition))
                 File.Copy(definition, XMLTag.FILE_NAME, true);
 
             ManualResetEvent ready = new ManualResetEvent(false);
+            // A local: the UI thread may not touch this class's statics before this constructor ends.
+            Control context = null;
             Thread thread = new Thread(() =>
             {
-                context_ = new Control();
-                context_.CreateControl();
+                context = new Control();
+                context.CreateControl();
                 ready.Set();
                 Application.Run();
             });
@@ -37,6 +39,23 @@ namespace DATACONNECTION.Tests
             thread.IsBackground = true;
             thread.Start();
             ready.WaitOne();
+            context_ = context;
+        }
+
+        private static FormMain main_;
+
+        /// <summary>
+        /// The program's main window, made and shown once for the run as the program has one: its
+        /// handlers stay on FsmUSBComm's static events.
+        /// </summary>
+        public static FormMain Main
+        {
+            get
+            {
+                if (main_ == null)
+                    Ui(() => { main_ = new FormMain(); main_.Show(); });
+                return main_;
+            }
         }
 
         /// <summary>Runs on the UI thread and waits for the result.</summary>
