@@ -12,9 +12,10 @@ Public Class SplicerCommandTests
     Private ReadOnly server As UsbFsm12ServerClass
 
     Public Sub New()
+        Dim before As String = Environment.GetEnvironmentVariable("FSM12_PLUGGED")
         Environment.SetEnvironmentVariable("FSM12_PLUGGED", plug)
         server = New UsbFsm12ServerClass()
-        Environment.SetEnvironmentVariable("FSM12_PLUGGED", Nothing)
+        Environment.SetEnvironmentVariable("FSM12_PLUGGED", before)
         Dim until As Date = Date.Now.AddSeconds(5)
         While server.Command("$ENT", 100) AndAlso Date.Now < until
             Thread.Sleep(20)
