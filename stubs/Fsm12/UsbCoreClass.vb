@@ -202,14 +202,15 @@ Namespace Fsm12
             If id = streamId Then RaiseEvent StreamingTerminated(Me, EventArgs.Empty)
         End Sub
 
-        ' One camera view: two fibers gap pixels apart (offset in the Y view) and a caption.
+        ' One camera view (portrait, as the program shows it): two fibers gap pixels apart, offset
+        ' in the Y view, and a caption.
         Private Shared Function Picture(ByVal view As String, ByVal gap As Integer, ByVal caption As String) As Bitmap
-            Dim bmp As New Bitmap(320, 240)
+            Dim bmp As New Bitmap(240, 320)
             Using g As Graphics = Graphics.FromImage(bmp)
                 g.Clear(Color.FromArgb(20, 30, 40))
                 Dim shift As Integer = If(view = "Y", 8, 0)
-                g.FillRectangle(Brushes.Gainsboro, 0, 100, 160 - gap \ 2, 40)
-                g.FillRectangle(Brushes.Gainsboro, 160 + (gap + 1) \ 2, 100 + shift, 160, 40)
+                g.FillRectangle(Brushes.Gainsboro, 100, 0, 40, 160 - gap \ 2)
+                g.FillRectangle(Brushes.Gainsboro, 100 + shift, 160 + (gap + 1) \ 2, 40, 160)
                 g.DrawString(view & "  " & caption, SystemFonts.DefaultFont, Brushes.Yellow, 4, 4)
             End Using
             Return bmp

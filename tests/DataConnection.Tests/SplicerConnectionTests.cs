@@ -1,4 +1,5 @@
 using System.IO;
+using System.Linq;
 using System.Reflection;
 using System.Windows.Forms;
 using System.Xml;
@@ -14,10 +15,7 @@ namespace DATACONNECTION.Tests
     {
         private static string Status(FormMain main)
         {
-            foreach (Control control in main.Controls)
-                if (control is StatusStrip)
-                    return ((StatusStrip)control).Items[0].Text;
-            return null;
+            return main.Controls.OfType<StatusStrip>().First().Items[0].Text;
         }
 
         private static void Unplug(FormMain main)
