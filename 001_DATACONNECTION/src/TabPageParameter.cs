@@ -1129,10 +1129,10 @@ namespace DATACONNECTION
                                 }
                                 // Sleeve type is sent from the sleevetypes array, not from the
                                 // cell text, because the cell holds the display text while the
-                                // array holds the raw code; that array is indexed from the start
-                                // of the range.
+                                // array holds the raw code; that array is indexed by grid column,
+                                // like the cell.
                                 if (definition.identifier == ID_SLEEVETYPE)
-                                    sendStr += "|" + definition.identifier + "=" + sleevetypes[columnindex - pnlIndex.StartNumber];
+                                    sendStr += "|" + definition.identifier + "=" + sleevetypes[columnindex - startColumnNumber];
                                 else
                                     sendStr += "|" + definition.identifier + "=" + definition.ReplaceTextToCommand((string)cell.Value, fibermode);
                             }
@@ -1503,7 +1503,7 @@ namespace DATACONNECTION
                         }
                         if (definition.identifier == ID_SLEEVETYPE)
                         {
-                            values += "|" + definition.identifier + "=" + sleevetypes[column-pnlIndex.StartNumber];
+                            values += "|" + definition.identifier + "=" + sleevetypes[column - number];
                         }
                         else
                         {

@@ -1,5 +1,7 @@
 using System;
+using System.Collections.Generic;
 using System.IO;
+using System.Linq;
 using System.Threading;
 using System.Windows.Forms;
 using Xunit;
@@ -119,6 +121,35 @@ namespace DATACONNECTION.Tests
                 found.Close();
                 return text;
             });
+        }
+
+        /// <summary>
+        /// Waits for a file dialog (Open or Save), types the path into its file name box and presses
+        /// its Open or Save button.
+        /// </summary>
+        public static void AnswerFileDialog(string path)
+        {
+            ComboBox name = null;
+            if (!WaitFor(() => (name = Application.OpenForms.Cast<Form>().Where(form => form.Modal && form.Visible && form.AcceptButton != null)
+                    .SelectMany(FileNameBoxes).FirstOrDefault()) != null))
+                throw new InvalidOperationException("No file dialog opened: " + CloseModal(DialogResult.Cancel, 100));
+            Ui(() =>
+            {
+                name.Text = path;
+                ((Button)name.FindForm().AcceptButton).PerformClick();
+            });
+        }
+
+        // Mono's file dialog names the file in its one plain combo box that can be typed in.
+        private static IEnumerable<ComboBox> FileNameBoxes(Control control)
+        {
+            foreach (Control child in control.Controls)
+            {
+                if (child.GetType() == typeof(ComboBox) && ((ComboBox)child).DropDownStyle == ComboBoxStyle.DropDown)
+                    yield return (ComboBox)child;
+                foreach (ComboBox box in FileNameBoxes(child))
+                    yield return box;
+            }
         }
 
         // A message box keeps its message in a field of its own; other windows have none.

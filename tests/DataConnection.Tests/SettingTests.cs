@@ -1,0 +1,220 @@
+using System.IO;
+using System.Linq;
+using System.Windows.Forms;
+using NPOI.HSSF.UserModel;
+using Xunit;
+
+namespace DATACONNECTION.Tests
+{
+    /// <summary>
+    /// The Setting tab (TabFormParameter and its three TabPageParameter pages, as FormMain builds
+    /// them) against the simulated splicer; each test plugs in a splicer of its own data file.
+    /// </summary>
+    public class SettingTests
+    {
+        internal const string S12 = "INF|MODELNAME=12S|FIRMVER=V1.00|SERNUM=S1|LICENSEDAREA=WORLD\n";
+
+        // Plugs in a splicer with the given data (kept in file) and waits until the program is connected.
+        internal static void Plug(string file, string data)
+        {
+            File.WriteAllText(file, data);
+            File.WriteAllText("splicer.plugged", Path.GetFullPath(file));
+            Assert.True(TestHost.WaitFor(() => FsmUSBComm.isReady && !FsmUSBComm.isBusy && FsmParam.modelName != ""));
+        }
+
+        internal static void Unplug()
+        {
+            File.Delete("splicer.plugged");
+            Assert.True(TestHost.WaitFor(() => !FsmUSBComm.isAttached));
+        }
+
+        // The Setting tab selected, with the given page of it.
+        internal static TabPageParameter Page(int index)
+        {
+            FormMain main = TestHost.Main;
+            return TestHost.Ui(() =>
+            {
+                TabControl tabs = AgentModeTests.Field<TabControl>(main, "tabControl_");
+                tabs.SelectedIndex = 1;
+                TabControl pages = tabs.TabPages[1].Controls[0].Controls.OfType<TabControl>().First();
+                pages.SelectedIndex = index;
+                return (TabPageParameter)pages.TabPages[index];
+            });
+        }
+
+        internal static TabFormParameter Setting(TabPageParameter page)
+        {
+            return AgentModeTests.Field<TabFormParameter>(page, "parent_");
+        }
+
+        private static volatile bool clicking_;
+
+        // Clicks the button as a user does, once it is shown and enabled; the click may open a modal window.
+        internal static void Click(Button button)
+        {
+            Assert.True(TestHost.WaitFor(() => button.CanSelect), button.Text);
+            clicking_ = true;
+            TestHost.Post(() => { button.PerformClick(); clicking_ = false; });
+        }
+
+        // Waits until the last click's handler has returned and its transfer has ended.
+        internal static void Done()
+        {
+            Assert.True(TestHost.WaitFor(() => !clicking_ && !FsmUSBComm.isBusy, 30000));
+        }
+
+        // A page button: 0 Upload, 1 Download.
+        internal static void Click(TabPageParameter page, int button)
+        {
+            Click(AgentModeTests.Field<ButtonPanel>(page, "pnlButtons").buttons_[button]);
+        }
+
+        internal static void Range(TabPageParameter page, string start, string end)
+        {
+            IndexPanel index = AgentModeTests.Field<IndexPanel>(page, "pnlIndex");
+            TestHost.Ui(() =>
+            {
+                AgentModeTests.Field<TextBox>(index, "tbxStart").Text = start;
+                AgentModeTests.Field<TextBox>(index, "tbxEnd").Text = end;
+            });
+        }
+
+        internal static DataGridView Grid(TabPageParameter page)
+        {
+            return AgentModeTests.Field<DataGridView>(page, "DGridViewSettings");
+        }
+
+        // The grid row of a parameter of the page's group for the model.
+        internal static int Row(string model, string group, string id)
+        {
+            ParameterCollection c = (ParameterCollection)(model == "12R" ? FsmParam.parametersTable12R : FsmParam.parametersTable12S)[group];
+            return c.parameters.ToList().FindIndex(item => item.definition.identifier == id);
+        }
+
+        internal static string Cell(TabPageParameter page, string group, string id, int column)
+        {
+            return TestHost.Ui(() => (string)Grid(page)[column, Row(page.modelName, group, id)].Value);
+        }
+
+        [Fact]
+        public void APageIsDownloadedEditedWithTheSliderUploadedAndReadBack()
+        {
+            TabPageParameter page = Page(1);
+            Plug("page.txt", File.ReadAllText(Path.Combine(Path.GetDirectoryName(typeof(FsmParam).Assembly.Location), "splicer.txt")));
+            try
+            {
+                Range(page, "1", "3");
+                Click(page, 1);
+                Done();
+                Assert.Equal(new[] { "60mmS", "40mmS", "BLANK" }, Enumerable.Range(0, 3).Select(c => Cell(page, "HEAT", "SLEEVETYPE", c)));
+                Assert.Equal("45", Cell(page, "HEAT", "HEATTIME", 1));
+                // A BLANK mode's rows are hidden: read-only, written in the back color.
+                DataGridViewCell hidden = TestHost.Ui(() => Grid(page)[2, Row("12S", "HEAT", "HEATTIME")]);
+                Assert.True(hidden.ReadOnly);
+                Assert.Equal(DCVisual.GridCell.COLOR_BACK_DISABLE, TestHost.Ui(() => hidden.InheritedStyle.ForeColor));
+
+                // A click on a numeric cell opens the slider; one step up is a second more.
+                DataGridView grid = Grid(page);
+                MouseEventArgs at = TestHost.Ui(() =>
+                {
+                    System.Drawing.Rectangle r = grid.GetCellDisplayRectangle(1, Row("12S", "HEAT", "HEATTIME"), false);
+                    return new MouseEventArgs(MouseButtons.Left, 1, r.X + 5, r.Y + 5, 0);
+                });
+                TestHost.Post(() =>
+                {
+                    foreach (string name in new[] { "OnMouseDown", "OnMouseUp" })
+                        typeof(Control).GetMethod(name, System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(grid, new object[] { at });
+                });
+                FormSliderInput slider = null;
+                Assert.True(TestHost.WaitFor(() => (slider = Application.OpenForms.OfType<FormSliderInput>().FirstOrDefault(f => f.Visible)) != null));
+                TestHost.Ui(() =>
+                {
+                    AgentModeTests.Field<TrackBar>(slider, "trbValue").Value++;
+                    AgentModeTests.Field<Button>(slider, "btnOK").PerformClick();
+                });
+                Assert.True(TestHost.WaitFor(() => Cell(page, "HEAT", "HEATTIME", 1) == "46"));
+
+                // Only mode 2 is uploaded; it keeps its own sleeve.
+                Range(page, "2", "2");
+                Click(page, 0);
+                Assert.Contains(FsmText.MESSAGE_OVERWRITE_SPLICER_SETTINGS, TestHost.CloseModal());
+                Done();
+                TestHost.Ui(page.ClearGrid);
+                Range(page, "1", "3");
+                Click(page, 1);
+                Done();
+                Assert.Equal("46", Cell(page, "HEAT", "HEATTIME", 1));
+                Assert.Equal("40mmS", Cell(page, "HEAT", "SLEEVETYPE", 1));
+            }
+            finally
+            {
+                Unplug();
+            }
+        }
+
+        [Fact]
+        public void AllPagesAtOnceAreDownloadedSavedOpenedExportedAndUploaded()
+        {
+            TabPageParameter spl = Page(0), heat = Page(1), uty = Page(2);
+            TabFormParameter setting = Setting(spl);
+            Plug("all.txt", File.ReadAllText(Path.Combine(Path.GetDirectoryName(typeof(FsmParam).Assembly.Location), "splicer.txt")));
+            try
+            {
+                Click(AgentModeTests.Field<Button>(setting, "btnDownloadAll"));
+                Assert.True(TestHost.WaitFor(() => FsmParam.ConfigCheck() && !FsmUSBComm.isBusy, 30000));
+                Assert.Equal(100, TestHost.Ui(() => Grid(spl).ColumnCount));
+                Assert.Equal(30, TestHost.Ui(() => Grid(heat).ColumnCount));
+                Assert.Equal("WELCOME", Cell(uty, "UTY", "OPENTITLE2", 0));
+                byte[] lens = FsmParam.LensCompYHBytBuf;
+
+                // Save All, then a changed cell and blocks are put back by Open All.
+                Click(AgentModeTests.Field<Button>(setting, "btnSaveAll"));
+                TestHost.AnswerFileDialog(Path.GetFullPath("all.12s"));
+                Assert.Contains(FsmText.MESSAGE_SUCCESS, TestHost.CloseModal());
+                TestHost.Ui(() => Grid(heat)[0, Row("12S", "HEAT", "MODETITLE2")].Value = "CHANGED");
+                FsmParam.ResetConfig();
+                Click(AgentModeTests.Field<Button>(setting, "btnLoadAll"));
+                TestHost.AnswerFileDialog(Path.GetFullPath("all.12s"));
+                Assert.Contains(FsmText.MESSAGE_SUCCESS, TestHost.CloseModal());
+                Assert.Equal("STANDARD", Cell(heat, "HEAT", "MODETITLE2", 0));
+                Assert.Equal(lens, FsmParam.LensCompYHBytBuf);
+
+                // Excel All: one workbook, a sheet a page; hidden rows are left empty.
+                Click(AgentModeTests.Field<Button>(setting, "btnExcelAll"));
+                TestHost.AnswerFileDialog(Path.GetFullPath("all.xls"));
+                Assert.True(TestHost.WaitFor(() => AgentModeTests.Field<Button>(setting, "btnExcelAll").Enabled));
+                using (FileStream xls = File.OpenRead("all.xls"))
+                {
+                    HSSFWorkbook book = new HSSFWorkbook(xls);
+                    Assert.Equal(new[] { FsmText.TAB_CAPTION_SPLICE_MODE, FsmText.TAB_CAPTION_HEAT_MODE, FsmText.TAB_CAPTION_UTILITY },
+                        Enumerable.Range(0, book.NumberOfSheets).Select(book.GetSheetName));
+                    NPOI.SS.UserModel.ISheet sheet = book.GetSheetAt(0);
+                    Assert.Equal("No.3", sheet.GetRow(1).GetCell(4).StringCellValue);
+                    Assert.Equal("1500", sheet.GetRow(Row("12S", "SPL", "ARCTIME") + 2).GetCell(4).StringCellValue);
+                    Assert.Equal("", sheet.GetRow(Row("12S", "SPL", "PREFUSETIME") + 2).GetCell(4).StringCellValue);
+                }
+
+                // Upload All writes all three pages back.
+                TestHost.Ui(() => Grid(uty)[0, Row("12S", "UTY", "OPENTITLE2")].Value = "HELLO");
+                Click(AgentModeTests.Field<Button>(setting, "btnUploadAll"));
+                Assert.Contains(FsmText.MESSAGE_OVERWRITE_SPLICER_SETTINGS, TestHost.CloseModal());
+                Done();
+                Assert.Equal("%UTY|OPENTITLE2=HELLO", FsmUSBComm.SendTextAndReceiveText("%UTY|OPENTITLE2", 1000));
+
+                // A normal user saves and exports only with all eight config blocks whole; an agent without them.
+                FsmParam.LensCompYHBytBuf = new byte[10239];
+                TestHost.Ui(() => setting.ButtonEnableOfParent(true));
+                Assert.False(AgentModeTests.Field<Button>(setting, "btnSaveAll").Enabled || AgentModeTests.Field<Button>(setting, "btnExcelAll").Enabled);
+                CurrentConfig.userType_ = CurrentConfig.EnUserType.USER_AGENT;
+                TestHost.Ui(() => setting.ButtonEnableOfParent(true));
+                Assert.True(AgentModeTests.Field<Button>(setting, "btnSaveAll").Enabled && AgentModeTests.Field<Button>(setting, "btnExcelAll").Enabled);
+            }
+            finally
+            {
+                CurrentConfig.userType_ = CurrentConfig.EnUserType.USER_NORMAL;
+                FsmParam.ResetConfig();
+                Unplug();
+            }
+        }
+    }
+}
