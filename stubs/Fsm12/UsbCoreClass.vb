@@ -316,6 +316,8 @@ Namespace Fsm12
                     Next
                     Return Text(reply)
                 ElseIf head.StartsWith("#") AndAlso f.Skip(1).All(Function(x) x.Contains("=")) Then
+                    ' A group its data never names (neither KEY nor KEY's -* line) its firmware lacks: refused.
+                    If Not records.ContainsKey(head.Substring(1)) AndAlso Not records.ContainsKey(Regex.Replace(head.Substring(1), "-\d+$", "-*")) Then Return {NAK}
                     Store(head.Substring(1), f)
                     Return {ACK}
                 ElseIf head = "!BPSLC" Then

@@ -34,6 +34,51 @@ namespace DATACONNECTION.Tests
             }
         }
 
+        [Fact]
+        public void BehindTheGateTheKeywordUnlocksAndTheConfigurationIsSentAndReadBack()
+        {
+            TabPageParameter spl = SettingTests.Page(0);
+            TabFormParameter setting = SettingTests.Setting(spl);
+            TabpageConfig config = Field<TabpageConfig>(setting, "FrmConfig");
+            SettingTests.Plug("agent.txt", SettingTests.S12);
+            try
+            {
+                CurrentConfig.userType_ = CurrentConfig.EnUserType.USER_AGENT;
+                TestHost.Ui(() => FormMain.ShowSecret());
+                Assert.Contains(FsmText.TAB_CAPTION_CONFIG_CODE, TestHost.Ui(() => SettingTabs(TestHost.Main)));
+                TestHost.Ui(() => ((TabControl)config.Parent).SelectedTab = config);
+
+                // The keyword must be 40 characters; the splicer ACKs it.
+                TextBox keyword = Field<TextBox>(config, "txtBoxPW");
+                TestHost.Ui(() => keyword.Text = new string('K', 39));
+                SettingTests.Click(Field<Button>(config, "btnUnlock"));
+                Assert.Contains(FsmText.ERROR_INPUT, TestHost.CloseModal());
+                TestHost.Ui(() => keyword.Text = new string('K', 40));
+                SettingTests.Click(Field<Button>(config, "btnUnlock"));
+                Assert.Null(TestHost.CloseModal(DialogResult.OK, 1000));
+
+                // The eight blocks of Download All, changed, are sent back and read again.
+                SettingTests.Click(Field<Button>(setting, "btnDownloadAll"));
+                Assert.True(TestHost.WaitFor(() => config.btnConfig.Enabled, 30000));
+                byte[][] blocks = { FsmParam.SecretBytBuf, FsmParam.FluidBytBuf, FsmParam.LensCompXMBytBuf, FsmParam.LensCompXLBytBuf,
+                    FsmParam.LensCompXHBytBuf, FsmParam.LensCompYMBytBuf, FsmParam.LensCompYLBytBuf, FsmParam.LensCompYHBytBuf };
+                foreach (byte[] block in blocks)
+                    block[block.Length - 1] ^= 0xFF;
+                SettingTests.Click(config.btnConfig);
+                Assert.True(TestHost.WaitFor(() => !config.IsTransferring && config.btnConfig.Enabled, 30000));
+                SettingTests.Click(Field<Button>(setting, "btnDownloadAll"));
+                Assert.True(TestHost.WaitFor(() => FsmParam.SecretBytBuf != blocks[0] && config.btnConfig.Enabled, 30000));
+                Assert.Equal(blocks, new[] { FsmParam.SecretBytBuf, FsmParam.FluidBytBuf, FsmParam.LensCompXMBytBuf, FsmParam.LensCompXLBytBuf,
+                    FsmParam.LensCompXHBytBuf, FsmParam.LensCompYMBytBuf, FsmParam.LensCompYLBytBuf, FsmParam.LensCompYHBytBuf });
+            }
+            finally
+            {
+                CurrentConfig.userType_ = CurrentConfig.EnUserType.USER_NORMAL;
+                FsmParam.ResetConfig();
+                SettingTests.Unplug();
+            }
+        }
+
         internal static string[] SettingTabs(FormMain main)
         {
             TabControl tabs = (TabControl)Field<TabControl>(main, "tabControl_").TabPages[1].Controls[0].Controls.OfType<TabControl>().First();

@@ -216,5 +216,93 @@ namespace DATACONNECTION.Tests
                 Unplug();
             }
         }
+
+        [Fact]
+        public void ValuesAreTakenByNameAndA12RAddsItsFiberCountAndInitialValues()
+        {
+            TabPageParameter page = Page(0);
+            ParameterCollection uty = (ParameterCollection)FsmParam.parametersTable12S["UTY"];
+            Assert.False(uty.SetValues("%UTY|opentitle1= A=B |SLEEPTIME=5"));
+            Assert.False(uty.SetValues("%UTY|opentitle1= A=B "));
+            Assert.Equal("A=B", uty[Row("12S", "UTY", "OPENTITLE1")].value);
+            Assert.Null(uty[Row("12S", "UTY", "SLEEPTIME")].value);
+            Assert.True(uty.SetValues(""));
+
+            string r12 = File.ReadAllText(Path.Combine(Path.GetDirectoryName(typeof(FsmParam).Assembly.Location), "splicer-12r.txt"));
+            Plug("r12.txt", r12 + "SPLINITIAL-MM-4|ARCTIME=1234\nSPLINITIAL-GI-4|ARCTIME=3333\n");
+            ParameterCollection spl = (ParameterCollection)FsmParam.parametersTable12R["SPL"];
+            try
+            {
+                // The fiber count joins the fiber type on the way in and leaves it on the way out.
+                Range(page, "1", "2");
+                Click(page, 1);
+                Done();
+                Assert.Equal(new[] { "SM4", "SM8" }, Enumerable.Range(0, 2).Select(c => Cell(page, "SPL", "FIBERTYPE", c)));
+                Click(page, 0);
+                TestHost.CloseModal();
+                Done();
+                Assert.Equal("%SPL-2|FIBERTYPE=SM|FIBERCOUNT=8", FsmUSBComm.SendTextAndReceiveText("%SPL-2|FIBERTYPE|FIBERCOUNT", 1000));
+
+                // Initial values of each fiber type (SM4 asked as SM-4); a JAPAN splicer has no MM types.
+                Assert.False(spl.UpdateInitialValue());
+                ParameterDefinition arc = spl[Row("12R", "SPL", "ARCTIME")].definition;
+                Assert.Equal(new[] { "2500", "3333", "1500" }, new[] { "SM4", "GI4", "MM4" }.Select(arc.GetInitial));
+                Unplug();
+                Assert.True(spl.UpdateInitialValue());
+            }
+            finally
+            {
+                Unplug();
+                FsmParam.DefineAllParametersFromFile();
+            }
+        }
+
+        [Fact]
+        public void MistakesAreReported()
+        {
+            Plug("mistakes.txt", S12);
+            try
+            {
+                foreach (string[] mistake in new[] {
+                    new[] { "0", "x", "3", FsmText.ERROR_NOT_NUMERIC }, new[] { "0", "0", "3", "Selected No : 1 - 100" }, new[] { "1", "1", "31", "Selected No : 1 - 30" } })
+                {
+                    TabPageParameter page = Page(int.Parse(mistake[0]));
+                    Range(page, mistake[1], mistake[2]);
+                    Click(page, 1);
+                    Assert.Contains(mistake[3], TestHost.CloseModal());
+                    Done();
+                }
+
+                // This splicer has no heater modes: it refuses to write one.
+                TabPageParameter heat = Page(1);
+                Range(heat, "1", "1");
+                Click(heat, 1);
+                Done();
+                Click(heat, 0);
+                TestHost.CloseModal();
+                Assert.Contains(FsmText.ERROR_SPLICER_NOT_READY, TestHost.CloseModal());
+                Done();
+
+                // Modes read from a 12R are not written to a 12S, page by page or all at once.
+                Unplug();
+                TabPageParameter spl = Page(0);
+                Plug("r12.txt", File.ReadAllText(Path.Combine(Path.GetDirectoryName(typeof(FsmParam).Assembly.Location), "splicer-12r.txt")));
+                Range(spl, "1", "1");
+                Click(spl, 1);
+                Done();
+                Unplug();
+                Plug("mistakes.txt", S12);
+                Click(spl, 0);
+                Assert.Contains(FsmText.ERROR_DIFFERENT_MODEL, TestHost.CloseModal());
+                Done();
+                Click(AgentModeTests.Field<Button>(Setting(spl), "btnUploadAll"));
+                Assert.Contains(FsmText.ERROR_DIFFERENT_MODEL, TestHost.CloseModal());
+                Done();
+            }
+            finally
+            {
+                Unplug();
+            }
+        }
     }
 }
