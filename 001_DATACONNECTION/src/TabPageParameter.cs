@@ -200,6 +200,9 @@ namespace DATACONNECTION
             DGridViewSettings.AllowUserToDeleteRows = false;
             DGridViewSettings.AllowUserToResizeRows = false;
             DGridViewSettings.AllowUserToResizeColumns = false;
+            // A binding context of its own from the start: Mono makes the window's on the first list
+            // edit and, rebinding the grid, ends that edit.
+            DGridViewSettings.BindingContext = new BindingContext();
             SetBackgroundWorker();
             Resize += TabPageParameter_Resize;
             DGridViewSettings.MouseDown += DGridViewSettings_MouseDown;
@@ -246,9 +249,10 @@ namespace DATACONNECTION
             }
         }
         CellPosition DownCell;
+        bool validating_;
         void DGridViewSettings_CellValidating(Object sender, DataGridViewCellValidatingEventArgs e)
         {
-            if (IsMemoryData)
+            if (IsMemoryData || validating_)
                 return;
 
             int r = e.RowIndex;
@@ -257,8 +261,11 @@ namespace DATACONNECTION
             ParameterDefinition definition = parameterCollection[r].definition;
 
             // EndEdit commits the typed text so the cell value below is the new one; a value that
-            // is too long is replaced by the value saved on CellEnter.
+            // is too long is replaced by the value saved on CellEnter. Mono's EndEdit raises this
+            // event again, which returns at once.
+            validating_ = true;
             DGridViewSettings.EndEdit();
+            validating_ = false;
             if (DGridViewSettings[c,r].Value == null)
                 return;
             string t = (string)DGridViewSettings[c, r].Value;
@@ -288,6 +295,8 @@ namespace DATACONNECTION
             {
                 FsmText.ShowErrorMessage(FsmText.ERROR_STRING_LENGTH(maxlen), "Data Connection");
                 DGridViewSettings[c, r].Value = preValue_;
+                // Mono commits the typed text after this event unless it is cancelled.
+                e.Cancel = true;
             }
         }
         void TabPageParameter_Resize(Object sender, EventArgs e)
@@ -733,12 +742,12 @@ namespace DATACONNECTION
                         {
                             if (definition.IsVisible(selectedMode))
                             {
-                                DGridViewSettings[column, row] = CreateComboBox(definition,
-                                    DGridViewSettings[column,row], str);
+                                ReplaceCell(column, row, CreateComboBox(definition,
+                                    DGridViewSettings[column,row], str));
                             }
                             else
                             {
-                                DGridViewSettings[column, row] = CreateHiddenCell(DGridViewSettings[column,row], str);
+                                ReplaceCell(column, row, CreateHiddenCell(DGridViewSettings[column,row], str));
                             }
                         }
                     }
@@ -1737,6 +1746,8 @@ namespace DATACONNECTION
                     rowOfModeSelect_ = index;
                 }
             }
+            // Mono leaves the header width to be sized on request.
+            DGridViewSettings.AutoResizeRowHeadersWidth(DGridViewSettings.RowHeadersWidthSizeMode);
 
             for (int cl = 0; cl < pnlIndex.Count; cl++)
             {
@@ -1812,7 +1823,7 @@ namespace DATACONNECTION
                                         }
                                     }
                                 }
-                                DGridViewSettings[cl, row] = comboboxcell;
+                                ReplaceCell(cl, row, comboboxcell);
                             }
                         }
                     }
@@ -2393,6 +2404,19 @@ namespace DATACONNECTION
         #endregion
 
         #region utilities
+        /// <summary>
+        /// Puts the cell in place of the grid's. Mono's cell indexer inserts rather than replaces,
+        /// so there the old cell, pushed one column on, is taken out again.
+        /// </summary>
+        private void ReplaceCell(int column, int row, DataGridViewCell cell)
+        {
+            DataGridViewCellCollection cells = DGridViewSettings.Rows[row].Cells;
+            DataGridViewCell old = cells[column];
+            cells[column] = cell;
+            if (column + 1 < cells.Count && cells[column + 1] == old)
+                cells.RemoveAt(column + 1);
+        }
+
         /// <summary>
         /// readOnly applies only to visible editable cells; hidden or not editable cells are always
         /// read-only. Hidden cells use the back color for text too, so their value is not seen.

@@ -96,8 +96,20 @@ namespace DATACONNECTION.Tests
             return TestHost.Ui(() => (string)Grid(page)[column, Row(page.modelName, group, id)].Value);
         }
 
+        // A left click on a grid cell, as the grid gets it; it may open a dialog.
+        internal static void ClickCell(DataGridView grid, int column, int row)
+        {
+            TestHost.Post(() =>
+            {
+                System.Drawing.Rectangle r = grid.GetCellDisplayRectangle(column, row, false);
+                MouseEventArgs at = new MouseEventArgs(MouseButtons.Left, 1, r.X + 5, r.Y + 5, 0);
+                foreach (string name in new[] { "OnMouseDown", "OnMouseUp" })
+                    typeof(Control).GetMethod(name, System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(grid, new object[] { at });
+            });
+        }
+
         [Fact]
-        public void APageIsDownloadedEditedWithTheSliderUploadedAndReadBack()
+        public void APageIsDownloadedEditedByListAndSliderUploadedAndReadBack()
         {
             TabPageParameter page = Page(1);
             Plug("page.txt", File.ReadAllText(Path.Combine(Path.GetDirectoryName(typeof(FsmParam).Assembly.Location), "splicer.txt")));
@@ -113,18 +125,29 @@ namespace DATACONNECTION.Tests
                 Assert.True(hidden.ReadOnly);
                 Assert.Equal(DCVisual.GridCell.COLOR_BACK_DISABLE, TestHost.Ui(() => hidden.InheritedStyle.ForeColor));
 
-                // A click on a numeric cell opens the slider; one step up is a second more.
+                // A click on a list cell opens its list; another sleeve resets the mode to its initial values.
                 DataGridView grid = Grid(page);
-                MouseEventArgs at = TestHost.Ui(() =>
-                {
-                    System.Drawing.Rectangle r = grid.GetCellDisplayRectangle(1, Row("12S", "HEAT", "HEATTIME"), false);
-                    return new MouseEventArgs(MouseButtons.Left, 1, r.X + 5, r.Y + 5, 0);
-                });
+                ClickCell(grid, 0, Row("12S", "HEAT", "SLEEVETYPE"));
+                ComboBox list = null;
+                Assert.True(TestHost.WaitFor(() => (list = grid.EditingControl as ComboBox) != null && list.DroppedDown));
+                TestHost.Post(() => { list.SelectedItem = "40mmS"; list.DroppedDown = false; });
+                Assert.Contains(FsmText.MESSAGE_RESET_ALL_PARAMETER, TestHost.CloseModal(DialogResult.Yes));
+                Assert.True(TestHost.WaitFor(() => Cell(page, "HEAT", "HEATTIME", 0) == "45"));
+                Assert.Equal(new[] { "ON", "ON", "" }, Enumerable.Range(0, 3).Select(c => Cell(page, "HEAT", "COOLING", c)));
+
+                // A title longer than a heater mode takes is refused; the cell keeps the old one.
                 TestHost.Post(() =>
                 {
-                    foreach (string name in new[] { "OnMouseDown", "OnMouseUp" })
-                        typeof(Control).GetMethod(name, System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(grid, new object[] { at });
+                    grid.CurrentCell = grid[1, Row("12S", "HEAT", "MODETITLE1")];
+                    grid.BeginEdit(true);
+                    grid.EditingControl.Text = "TOO LONG";
+                    grid.EndEdit();
                 });
+                Assert.Contains(FsmText.ERROR_STRING_LENGTH(7), TestHost.CloseModal());
+                Assert.True(TestHost.WaitFor(() => Cell(page, "HEAT", "MODETITLE1", 1) == "40mm"));
+
+                // A click on a numeric cell opens the slider; one step up is a second more.
+                ClickCell(grid, 1, Row("12S", "HEAT", "HEATTIME"));
                 FormSliderInput slider = null;
                 Assert.True(TestHost.WaitFor(() => (slider = Application.OpenForms.OfType<FormSliderInput>().FirstOrDefault(f => f.Visible)) != null));
                 TestHost.Ui(() =>
@@ -182,7 +205,7 @@ namespace DATACONNECTION.Tests
                 // Excel All: one workbook, a sheet a page; hidden rows are left empty.
                 Click(AgentModeTests.Field<Button>(setting, "btnExcelAll"));
                 TestHost.AnswerFileDialog(Path.GetFullPath("all.xls"));
-                Assert.True(TestHost.WaitFor(() => AgentModeTests.Field<Button>(setting, "btnExcelAll").Enabled));
+                Done();
                 using (FileStream xls = File.OpenRead("all.xls"))
                 {
                     HSSFWorkbook book = new HSSFWorkbook(xls);
@@ -272,6 +295,13 @@ namespace DATACONNECTION.Tests
                     Assert.Contains(mistake[3], TestHost.CloseModal());
                     Done();
                 }
+
+                // A file that is not a settings file is not opened.
+                File.WriteAllText("junk.12s", "not a settings file");
+                Click(AgentModeTests.Field<Button>(Setting(Page(0)), "btnLoadAll"));
+                TestHost.AnswerFileDialog(Path.GetFullPath("junk.12s"));
+                Assert.Contains(FsmText.ERROR_FILE_OPEN, TestHost.CloseModal());
+                Done();
 
                 // This splicer has no heater modes: it refuses to write one.
                 TabPageParameter heat = Page(1);
