@@ -4,7 +4,8 @@
 set -u
 cd "$(dirname "$0")"
 dotnet build DataConnection.slnx -nologo -v q -clp:ErrorsOnly || { echo "0 passed, 1 failed"; exit 1; }
-runner="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
+# The build copies the runner beside the tests (see DataConnection.Tests.csproj).
+runner=tests/DataConnection.Tests/bin/Debug/net48/xunit.console.exe
 xvfb=""
 [ -n "${DISPLAY:-}" ] || xvfb="xvfb-run -a -s -screen\ 0\ 1280x1024x24"
 out=$(mktemp)
