@@ -676,7 +676,8 @@ namespace DATACONNECTION
 			if (!File.Exists(proc.StartInfo.FileName))
 				return true;
 
-			proc.StartInfo.Arguments = @"C:\Elnozo\12Series\DataConnection\fsmdc.ini autoupdate";
+			// Quoted: unquoted, Mono's argument splitting takes the backslashes for escapes.
+			proc.StartInfo.Arguments = @"""C:\Elnozo\12Series\DataConnection\fsmdc.ini"" autoupdate";
 			
 			if(isWindows6_x)
 				proc.StartInfo.Verb = OPTION_RUNAS;

@@ -26,10 +26,12 @@ namespace DATACONNECTION.Tests
                 File.Copy(definition, XMLTag.FILE_NAME, true);
 
             ManualResetEvent ready = new ManualResetEvent(false);
+            Control context = null;
+            // The thread may not touch this class's fields while this constructor waits for it.
             Thread thread = new Thread(() =>
             {
-                context_ = new Control();
-                context_.CreateControl();
+                context = new Control();
+                context.CreateControl();
                 ready.Set();
                 Application.Run();
             });
@@ -37,6 +39,7 @@ namespace DATACONNECTION.Tests
             thread.IsBackground = true;
             thread.Start();
             ready.WaitOne();
+            context_ = context;
         }
 
         /// <summary>Runs on the UI thread and waits for the result.</summary>
