@@ -5,12 +5,14 @@
 // S-record image with model and version at the addresses Pcug reads, gzip-compressed and then
 // scattered the way ShuffleEX does with interval 3. What it lists comes from a data file read at
 // every request, so a test can serve a newer program or firmware.
-// Usage: mono UpdateServer.exe <port> [data file, default UpdateServer.txt beside it]
+// Usage: mono UpdateServer.exe <port, 0 for any free one> [data file, default UpdateServer.txt
+// beside it]; it prints "listening on http://127.0.0.1:<port>/" once it listens.
 using System;
 using System.Collections.Generic;
 using System.IO;
 using System.IO.Compression;
 using System.Net;
+using System.Net.Sockets;
 using System.Text;
 using System.Xml;
 
@@ -21,10 +23,18 @@ namespace UpdateServer
         static int Main(string[] args)
         {
             string dataFile = args.Length > 1 ? args[1] : Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "UpdateServer.txt");
+            int port = int.Parse(args[0]);
+            if (port == 0)
+            {
+                TcpListener free = new TcpListener(IPAddress.Loopback, 0);
+                free.Start();
+                port = ((IPEndPoint)free.LocalEndpoint).Port;
+                free.Stop();
+            }
             HttpListener listener = new HttpListener();
-            listener.Prefixes.Add("http://127.0.0.1:" + int.Parse(args[0]) + "/");
+            listener.Prefixes.Add("http://127.0.0.1:" + port + "/");
             listener.Start();
-            Console.WriteLine("listening on http://127.0.0.1:" + args[0] + "/");
+            Console.WriteLine("listening on http://127.0.0.1:" + port + "/");
             while (true)
             {
                 HttpListenerContext context = listener.GetContext();

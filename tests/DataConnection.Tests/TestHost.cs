@@ -40,6 +40,39 @@ namespace DATACONNECTION.Tests
             thread.Start();
             ready.WaitOne();
             context_ = context;
+
+            // The update server stand-in for the run; fsmdc.ini names it before any window asks it,
+            // and CancelDate has the user pass over what it lists, so no offer opens at start.
+            File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "UpdateServer.txt"), ServerData, true);
+            StartServer();
+            AppDomain.CurrentDomain.ProcessExit += (sender, e) => StopServer();
+            IniFile.SelnodorServerName.value = "http://127.0.0.1:" + serverPort_;
+            IniFile.cancelDate.value = "9999/12/31";
+        }
+
+        /// <summary>The update server stand-in's data file, read at every request.</summary>
+        public const string ServerData = "UpdateServer.txt";
+
+        private static int serverPort_;
+        private static System.Diagnostics.Process server_;
+
+        /// <summary>Starts the update server stand-in on a free loopback port, or again on the one it had.</summary>
+        public static void StartServer()
+        {
+            System.Diagnostics.ProcessStartInfo start = new System.Diagnostics.ProcessStartInfo(
+                Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "UpdateServer.exe"), serverPort_ + " " + ServerData);
+            start.UseShellExecute = false;
+            start.RedirectStandardOutput = true;
+            start.RedirectStandardError = true;
+            server_ = System.Diagnostics.Process.Start(start);
+            serverPort_ = new Uri(server_.StandardOutput.ReadLine().Substring("listening on ".Length)).Port;
+        }
+
+        public static void StopServer()
+        {
+            if (!server_.HasExited)
+                server_.Kill();
+            server_.WaitForExit();
         }
 
         /// <summary>Runs on the UI thread and waits for the result.</summary>
