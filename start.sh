@@ -19,6 +19,7 @@ for _ in $(seq 50); do grep -q listening UpdateServer.log && break; sleep 0.2; d
 ini='C:\Elnozo\12Series\DataConnection\fsmdc.ini'
 touch "$ini"
 awk -v key="Server=$(sed -n 's|listening on \(http://[0-9.:]*\)/|\1|p' UpdateServer.log)" '
+    { sub(/\r$/, "") }
     /^\[/ { fsmdc = tolower($0) == "[fsmdc]" }
     !(fsmdc && tolower($0) ~ /^server *=/) { print }
     tolower($0) == "[fsmdc]" { print key; found = 1 }

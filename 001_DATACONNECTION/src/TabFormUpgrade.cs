@@ -432,7 +432,7 @@ namespace DATACONNECTION
 					if (FsmText.ShowQuestionMessage(FsmText.MESSAGE_UPDATE_ITSSELF, FsmText.MESSAGE_NEW_PC_APPLICATION_FOUND))
 					{
 						RenewStatus(EnUpgradeState.STATE_UPDATE_PC_SOFTWARE);
-						UpdatePcSoftware();
+						ret = UpdatePcSoftware();	// it closes the window itself when started up
 					}
 				}
 			}
