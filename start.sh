@@ -9,6 +9,15 @@ program="$PWD/001_DATACONNECTION/src/bin/Debug/net48/DataConnection12.exe"
 server="$PWD/stubs/UpdateServer/bin/Debug/net48/UpdateServer.exe"
 mkdir -p run
 cd run
+# The program's own data file in place (the program rewrites it when a splicer brings newer
+# initial values), at the fixed path the program reads: under Mono one file of that name here.
+[ -f 'C:\Elnozo\12Series\DataConnection\definition.xml' ] ||
+    cp "$(dirname "$program")/definition.xml" 'C:\Elnozo\12Series\DataConnection\definition.xml'
+# Mono's registry kept here: HKLM's Common Startup, which the Upgrade tab reads, points at run/Startup.
+export MONO_REGISTRY_PATH="$PWD/registry"
+key="$MONO_REGISTRY_PATH/LocalMachine/software/microsoft/windows/currentversion/explorer/user shell folders"
+mkdir -p "$key" Startup
+printf '<values>\n<value name="Common Startup"\ntype="string">%s</value>\n</values>\n' "$PWD/Startup" >"$key/values.xml"
 # The update server stand-in on a free loopback port, stopped when the program ends. It serves
 # run/UpdateServer.txt, read at every request (edit it to serve a newer firmware or program), and
 # fsmdc.ini's Server key names it.

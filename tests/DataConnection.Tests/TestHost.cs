@@ -21,13 +21,17 @@ namespace DATACONNECTION.Tests
             string folder = Path.Combine(Path.GetTempPath(), "dc-tests-" + Guid.NewGuid().ToString("N"));
             Directory.CreateDirectory(folder);
             Environment.CurrentDirectory = folder;
-            string definition = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "definition.xml");
+            // Mono's registry for the run, as start.sh seeds it: the Upgrade tab reads Common Startup.
+            Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Path.Combine(folder, "registry"));
+            Microsoft.Win32.Registry.LocalMachine.CreateSubKey(@"SOFTWARE\Microsoft\Windows\CurrentVersion\Explorer\User Shell Folders")
+                .SetValue("Common Startup", Directory.CreateDirectory(Path.Combine(folder, "Startup")).FullName);
+            string definition = Path.Combine(Path.GetDirectoryName(typeof(TestHost).Assembly.Location), "definition.xml");
             if (File.Exists(definition))
                 File.Copy(definition, XMLTag.FILE_NAME, true);
 
             ManualResetEvent ready = new ManualResetEvent(false);
+            // The thread must not touch TestHost's static fields while this constructor waits for it.
             Control context = null;
-            // The thread may not touch this class's fields while this constructor waits for it.
             Thread thread = new Thread(() =>
             {
                 context = new Control();
@@ -43,7 +47,7 @@ namespace DATACONNECTION.Tests
 
             // The update server stand-in for the run; fsmdc.ini names it before any window asks it,
             // and CancelDate has the user pass over what it lists, so no offer opens at start.
-            File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "UpdateServer.txt"), ServerData, true);
+            File.Copy(Path.Combine(Path.GetDirectoryName(typeof(TestHost).Assembly.Location), "UpdateServer.txt"), ServerData, true);
             StartServer();
             AppDomain.CurrentDomain.ProcessExit += (sender, e) => StopServer();
             IniFile.SelnodorServerName.value = "http://127.0.0.1:" + serverPort_;
@@ -60,7 +64,7 @@ namespace DATACONNECTION.Tests
         public static void StartServer()
         {
             System.Diagnostics.ProcessStartInfo start = new System.Diagnostics.ProcessStartInfo(
-                Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "UpdateServer.exe"), serverPort_ + " " + ServerData);
+                Path.Combine(Path.GetDirectoryName(typeof(TestHost).Assembly.Location), "UpdateServer.exe"), serverPort_ + " " + ServerData);
             start.UseShellExecute = false;
             start.RedirectStandardOutput = true;
             start.RedirectStandardError = true;
@@ -73,6 +77,26 @@ namespace DATACONNECTION.Tests
             if (!server_.HasExited)
                 server_.Kill();
             server_.WaitForExit();
+        }
+
+        private static FormMain main_;
+
+        /// <summary>
+        /// The program's main window, made and shown once for the run as Program does; the static
+        /// events of FsmUSBComm and the others stay bound to it.
+        /// </summary>
+        public static FormMain Main
+        {
+            get
+            {
+                if (main_ == null)
+                {
+                    Post(() => { FormMain main = new FormMain(); main.Show(); main_ = main; });
+                    if (!WaitFor(() => main_ != null, 60000))
+                        throw new InvalidOperationException("The main window did not open: " + CloseModal());
+                }
+                return main_;
+            }
         }
 
         /// <summary>Runs on the UI thread and waits for the result.</summary>
