@@ -270,6 +270,7 @@ namespace DATACONNECTION
             }
             // On success the normal-mode side is told it is detached before the upgrade-mode side
             // is told it is attached.
+            isUpgradeMode_ = true;
             AttachUsbOnNormalMode(false);
             AttachUsbOnPcugMode(true);
             return false;

@@ -266,6 +266,7 @@ namespace DATACONNECTION
 			FormMain.SetStartup += SetStartUp;
 
 			tmrCheckSpicerVersion.Tick += tmrCheckSpicerVersion_Tick;
+			tmrCheckSpicerVersion.Interval = INTERVAL_CHECK_VERSION_TIMER;
 
             //デリゲート（関数ポインタ）の登録
             SelectTabPage = delSelectTab;
@@ -304,7 +305,7 @@ namespace DATACONNECTION
 				{
 					StartProgress(0, 100, null);
 					downloadPhase = 0;
-					webClient.DownloadDataAsync(new Uri(urlUpdateServer + VersionManager.messageLocation + urlDummy));
+					webClient.DownloadDataAsync(new Uri(urlUpdateServer + VersionManager.firmwareLocation + urlDummy));
 				}
 				catch
 				{
@@ -495,6 +496,8 @@ namespace DATACONNECTION
 		/// <param name="isAttached">接続状態</param>
 		private void attachOnNormalMode(bool isAttached)
 		{
+			if (isAttached)
+				tmrCheckSpicerVersion.Start();
 			if (isAttached == false && upgradeState_.Equals(EnUpgradeState.STATE_CHANGING_UPGRADE_MODE) == true)
 				return;
 
