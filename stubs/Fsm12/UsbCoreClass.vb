@@ -4,7 +4,8 @@
 ' data file (its starting state), else FSM12_SPLICER, else splicer.txt; relative to this dll.
 ' Normal mode: text packets STX+text+NUL, answered with text+NUL, ACK or NAK, or a binary block.
 ' Upgrade mode (after ?PCUG): 8-byte frames (command byte 1, sector byte 3), replies with status
-' in byte 6, on a 4 MiB flash. A new packet drops an answer not yet read.
+' in byte 6, on a 4 MiB flash (data file line FLASH|WORN=n: sector n takes no writes).
+' A new packet drops an answer not yet read.
 Imports System.Collections.Generic
 Imports System.Drawing
 Imports System.IO
@@ -343,8 +344,10 @@ Namespace Fsm12
                     Dim size As Integer = SectorOf(n, start)
                     Dim status As Byte = 1
                     If p.Length = size Then
+                        Dim worn As String = Nothing            ' FLASH|WORN=n: sector n takes no more writes
+                        Record("FLASH").TryGetValue("WORN", worn)
                         For i As Integer = 0 To size - 1
-                            flash(start + i) = flash(start + i) And p(i)   ' programming only clears bits
+                            If worn <> CStr(n) Then flash(start + i) = flash(start + i) And p(i)   ' programming only clears bits
                         Next
                         written(n) = p
                         status = 0
