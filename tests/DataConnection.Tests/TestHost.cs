@@ -23,8 +23,9 @@ namespace DATACONNECTION.Tests
             Environment.CurrentDirectory = folder;
             // Mono's registry for the run, as start.sh seeds it: the Upgrade tab reads Common Startup.
             Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Path.Combine(folder, "registry"));
-            Microsoft.Win32.Registry.LocalMachine.CreateSubKey(@"SOFTWARE\Microsoft\Windows\CurrentVersion\Explorer\User Shell Folders")
-                .SetValue("Common Startup", Directory.CreateDirectory(Path.Combine(folder, "Startup")).FullName);
+            // Closed, so that Mono writes it out for the programs the tests start as well.
+            using (Microsoft.Win32.RegistryKey key = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(@"SOFTWARE\Microsoft\Windows\CurrentVersion\Explorer\User Shell Folders"))
+                key.SetValue("Common Startup", Directory.CreateDirectory(Path.Combine(folder, "Startup")).FullName);
             string definition = Path.Combine(Path.GetDirectoryName(typeof(TestHost).Assembly.Location), "definition.xml");
             if (File.Exists(definition))
                 File.Copy(definition, XMLTag.FILE_NAME, true);
