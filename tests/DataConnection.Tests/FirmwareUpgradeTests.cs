@@ -8,10 +8,7 @@ using Xunit;
 
 namespace DATACONNECTION.Tests
 {
-    /// <summary>
-    /// The Firmware Update tab writing the simulated splicer's flash (stubs/Fsm12) as a user does.
-    /// Versions above the update server's keep its offer on connect out of the way.
-    /// </summary>
+    /// <summary>The Firmware Update tab writing the simulated splicer's flash (stubs/Fsm12) as a user does.</summary>
     public class FirmwareUpgradeTests
     {
         private static Control Find(string name)
@@ -149,18 +146,27 @@ namespace DATACONNECTION.Tests
             TestHost.Ui(() => check.PerformClick());
             Assert.True(TestHost.WaitFor(() => VersionManager.isCheckedLatest && check.Enabled));
             Assert.Equal("V1.20", VersionManager.latestFirmware.version);
-            WithSplicer(() =>
+            int held = TestHost.VersionTimer.Interval;
+            TestHost.Ui(() => { TestHost.VersionTimer.Stop(); TestHost.VersionTimer.Interval = 2000; });    // the program's
+            try
             {
-                Plug("older", "V1.10");
-                Assert.Contains(FsmText.MESSAGE_NEW_FIRMWARE_FOUND_AND_ASK, TestHost.CloseModal(DialogResult.Cancel));
+                WithSplicer(() =>
+                {
+                    Plug("older", "V1.10");
+                    Assert.Contains(FsmText.MESSAGE_NEW_FIRMWARE_FOUND_AND_ASK, TestHost.CloseModal(DialogResult.Cancel));
 
-                Assert.True(TestHost.WaitFor(() => download.Enabled));
-                TestHost.Post(() => download.PerformClick());
-                Assert.Contains(FsmText.MESSAGE_BEFORE_FIRMWARE_UPGRADE, TestHost.CloseModal());
-                Assert.Contains(FsmText.MESSAGE_UPDATE_SUCCEED_AND_RESTART, TestHost.CloseModal(DialogResult.OK, 30000));
-                Assert.True(TestHost.WaitFor(() => FsmUSBComm.isReady && Status().Contains("Version: V1.20")));
-                Unplug();
-            });
+                    Assert.True(TestHost.WaitFor(() => download.Enabled));
+                    TestHost.Post(() => download.PerformClick());
+                    Assert.Contains(FsmText.MESSAGE_BEFORE_FIRMWARE_UPGRADE, TestHost.CloseModal());
+                    Assert.Contains(FsmText.MESSAGE_UPDATE_SUCCEED_AND_RESTART, TestHost.CloseModal(DialogResult.OK, 30000));
+                    Assert.True(TestHost.WaitFor(() => FsmUSBComm.isReady && Status().Contains("Version: V1.20")));
+                    Unplug();
+                });
+            }
+            finally
+            {
+                TestHost.Ui(() => { TestHost.VersionTimer.Stop(); TestHost.VersionTimer.Interval = held; });
+            }
         }
     }
 }

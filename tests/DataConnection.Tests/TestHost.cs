@@ -82,6 +82,8 @@ namespace DATACONNECTION.Tests
 
         private static FormMain main_;
 
+        public static System.Windows.Forms.Timer VersionTimer;
+
         /// <summary>
         /// The program's main window, made and shown once for the run as Program does; the static
         /// events of FsmUSBComm and the others stay bound to it.
@@ -95,6 +97,11 @@ namespace DATACONNECTION.Tests
                     Post(() => { FormMain main = new FormMain(); main.Show(); main_ = main; });
                     if (!WaitFor(() => main_ != null, 60000))
                         throw new InvalidOperationException("The main window did not open: " + CloseModal());
+                    // The upgrade tab's version timer offers the upgrade to a splicer older than the
+                    // server's firmware once it attaches; held back (an hour) but for a test that sets it.
+                    VersionTimer = (System.Windows.Forms.Timer)typeof(TabFormUpgrade).GetField("tmrCheckSpicerVersion",
+                        System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).GetValue(FormMain.SetStartup.Target);
+                    Ui(() => VersionTimer.Interval = 3600000);
                 }
                 return main_;
             }
