@@ -266,6 +266,7 @@ namespace DATACONNECTION
 			FormMain.SetStartup += SetStartUp;
 
 			tmrCheckSpicerVersion.Tick += tmrCheckSpicerVersion_Tick;
+			tmrCheckSpicerVersion.Interval = INTERVAL_CHECK_VERSION_TIMER;
 
             //デリゲート（関数ポインタ）の登録
             SelectTabPage = delSelectTab;
@@ -304,7 +305,7 @@ namespace DATACONNECTION
 				{
 					StartProgress(0, 100, null);
 					downloadPhase = 0;
-					webClient.DownloadDataAsync(new Uri(urlUpdateServer + VersionManager.messageLocation + urlDummy));
+					webClient.DownloadDataAsync(new Uri(urlUpdateServer + VersionManager.firmwareLocation + urlDummy));
 				}
 				catch
 				{
@@ -432,7 +433,7 @@ namespace DATACONNECTION
 					if (FsmText.ShowQuestionMessage(FsmText.MESSAGE_UPDATE_ITSSELF, FsmText.MESSAGE_NEW_PC_APPLICATION_FOUND))
 					{
 						RenewStatus(EnUpgradeState.STATE_UPDATE_PC_SOFTWARE);
-						UpdatePcSoftware();
+						ret = UpdatePcSoftware();	// it closes the window itself when started up
 					}
 				}
 			}
@@ -495,6 +496,8 @@ namespace DATACONNECTION
 		/// <param name="isAttached">接続状態</param>
 		private void attachOnNormalMode(bool isAttached)
 		{
+			if (isAttached)
+				tmrCheckSpicerVersion.Start();
 			if (isAttached == false && upgradeState_.Equals(EnUpgradeState.STATE_CHANGING_UPGRADE_MODE) == true)
 				return;
 
@@ -676,7 +679,8 @@ namespace DATACONNECTION
 			if (!File.Exists(proc.StartInfo.FileName))
 				return true;
 
-			proc.StartInfo.Arguments = @"C:\Elnozo\12Series\DataConnection\fsmdc.ini autoupdate";
+			// Quoted: unquoted, Mono's argument splitting takes the backslashes for escapes.
+			proc.StartInfo.Arguments = @"""C:\Elnozo\12Series\DataConnection\fsmdc.ini"" autoupdate";
 			
 			if(isWindows6_x)
 				proc.StartInfo.Verb = OPTION_RUNAS;
