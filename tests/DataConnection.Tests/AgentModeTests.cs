@@ -73,7 +73,9 @@ namespace DATACONNECTION.Tests
             }
             finally
             {
+                // The window as it was for the other tests: a normal user, no Config Code tab.
                 CurrentConfig.userType_ = CurrentConfig.EnUserType.USER_NORMAL;
+                TestHost.Ui(() => { if (config.Parent != null) ((TabControl)config.Parent).TabPages.Remove(config); });
                 FsmParam.ResetConfig();
                 SettingTests.Unplug();
             }

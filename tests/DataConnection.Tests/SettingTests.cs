@@ -22,6 +22,12 @@ namespace DATACONNECTION.Tests
             Assert.True(TestHost.WaitFor(() => FsmUSBComm.isReady && !FsmUSBComm.isBusy && FsmParam.modelName != ""));
         }
 
+        // A splicer data file shipped beside the program.
+        internal static string Shipped(string name)
+        {
+            return File.ReadAllText(Path.Combine(Path.GetDirectoryName(typeof(FsmParam).Assembly.Location), name));
+        }
+
         internal static void Unplug()
         {
             File.Delete("splicer.plugged");
@@ -112,7 +118,7 @@ namespace DATACONNECTION.Tests
         public void APageIsDownloadedEditedByListAndSliderUploadedAndReadBack()
         {
             TabPageParameter page = Page(1);
-            Plug("page.txt", File.ReadAllText(Path.Combine(Path.GetDirectoryName(typeof(FsmParam).Assembly.Location), "splicer.txt")));
+            Plug("page.txt", Shipped("splicer.txt"));
             try
             {
                 Range(page, "1", "3");
@@ -180,7 +186,7 @@ namespace DATACONNECTION.Tests
         {
             TabPageParameter spl = Page(0), heat = Page(1), uty = Page(2);
             TabFormParameter setting = Setting(spl);
-            Plug("all.txt", File.ReadAllText(Path.Combine(Path.GetDirectoryName(typeof(FsmParam).Assembly.Location), "splicer.txt")));
+            Plug("all.txt", Shipped("splicer.txt"));
             try
             {
                 Click(AgentModeTests.Field<Button>(setting, "btnDownloadAll"));
@@ -251,8 +257,7 @@ namespace DATACONNECTION.Tests
             Assert.Null(uty[Row("12S", "UTY", "SLEEPTIME")].value);
             Assert.True(uty.SetValues(""));
 
-            string r12 = File.ReadAllText(Path.Combine(Path.GetDirectoryName(typeof(FsmParam).Assembly.Location), "splicer-12r.txt"));
-            Plug("r12.txt", r12 + "SPLINITIAL-MM-4|ARCTIME=1234\nSPLINITIAL-GI-4|ARCTIME=3333\n");
+            Plug("r12.txt", Shipped("splicer-12r.txt") + "SPLINITIAL-MM-4|ARCTIME=1234\nSPLINITIAL-GI-4|ARCTIME=3333\n");
             ParameterCollection spl = (ParameterCollection)FsmParam.parametersTable12R["SPL"];
             try
             {
@@ -316,7 +321,7 @@ namespace DATACONNECTION.Tests
                 // Modes read from a 12R are not written to a 12S, page by page or all at once.
                 Unplug();
                 TabPageParameter spl = Page(0);
-                Plug("r12.txt", File.ReadAllText(Path.Combine(Path.GetDirectoryName(typeof(FsmParam).Assembly.Location), "splicer-12r.txt")));
+                Plug("other-12r.txt", Shipped("splicer-12r.txt"));
                 Range(spl, "1", "1");
                 Click(spl, 1);
                 Done();
