@@ -26,6 +26,8 @@ namespace DATACONNECTION
         public static DelUsbAttach AttachUsbOnPcugMode;
         public static DelUsbAttach AttachUsbFirst;
         public static DelUsbTransfer transferUSB;
+        public static UsbFsm12ServerClass.ImageReceivedEventHandler imageReceived;
+        public static EventHandler liveVideoTerminated;
 
         #region lock
         private static bool isUpgradeMode_ = false;
@@ -142,6 +144,8 @@ namespace DATACONNECTION
             UsbServer_ = new UsbFsm12ServerClass(handle);
             UsbServer.Attached += new EventHandler(Usb_Attached);
             UsbServer.Detached += new System.EventHandler(Usb_Detached);
+            UsbServer.ImageReceived += imageReceived;
+            UsbServer.LiveVideoTerminated += liveVideoTerminated;
             usbAttachTimer_.Interval = USB_ATTACH_WAIT_INTERVAL;
             usbAttachTimer_.Tick += new System.EventHandler(usbAttachTimer_Tick);
         }

@@ -32,6 +32,8 @@ namespace DATACONNECTION
             #endregion set even event-handler for mouse wheel on pnlBaseScreen
                     FsmUSBComm.AttachUsbOnNormalMode += EnableButtons;
                     FsmUSBComm.transferUSB += DisableButtonsDuringTransfer;
+                    FsmUSBComm.imageReceived += Usb_ImageReceived;
+                    FsmUSBComm.liveVideoTerminated += Usb_LiveVideoTerminated;
 		}
 	#endregion CONSTRUCTOR
 	private void panelMain_Resize(object sender, EventArgs e)
