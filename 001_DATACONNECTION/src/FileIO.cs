@@ -94,13 +94,11 @@ namespace DATACONNECTION
             {
                 return null;
             }
-            // The image goes through the clipboard before saving, which replaces whatever the user
-            // had on the clipboard.
+            // The image is also put on the clipboard, which replaces whatever the user had on the
+            // clipboard; a copy is saved, as Mono's clipboard gives no image back.
             Clipboard.SetImage(saveImage);
-            pictureBox1.Image = Clipboard.GetImage();
-            // Image.Save with only a path picks the encoder from the image's raw format, not from
-            // the chosen extension.
-            pictureBox1.Image.Save(saveFileDialog1.FileName);
+            pictureBox1.Image = new Bitmap(saveImage);
+            pictureBox1.Image.Save(saveFileDialog1.FileName, System.Drawing.Imaging.ImageFormat.Jpeg);
             return saveFileDialog1.FileName;
         }
     }
