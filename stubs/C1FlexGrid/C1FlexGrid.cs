@@ -38,7 +38,7 @@ namespace C1.Win.C1FlexGrid
             else
                 book = new HSSFWorkbook();
             int old = book.GetSheetIndex(sheetName);
-            if (old >= 0) book.RemoveSheetAt(old);
+            if (old >= 0 && book.NumberOfSheets > 0) book.RemoveSheetAt(old);   // NPOI gives "Sheet1" index 0 in an empty book
             ISheet sheet = book.CreateSheet(sheetName);
             for (int col = 0; col < Cols.Count; col++)
                 sheet.SetColumnWidth(col, System.Math.Min(255, Cols[col].Width / 7 + 1) * 256);
