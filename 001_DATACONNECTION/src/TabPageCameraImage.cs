@@ -588,7 +588,7 @@ namespace DATACONNECTION
                 this.lsbErr.Font = new Font("Arial", 9.0F, FontStyle.Bold, GraphicsUnit.Point, ((byte)(0)));
                 this.lsbErr.FormattingEnabled = true;
                 this.lsbErr.ItemHeight = 15;
-                // Starts with one empty item, which stays above the error codes added later.
+                // Starts with one empty item; IniPicturePanel empties the list before each download.
                 this.lsbErr.Items.AddRange(new object[] {
             ""});
                 this.lsbErr.Location = new Point(459, 37);
@@ -753,7 +753,7 @@ namespace DATACONNECTION
                 this.pnlPicture.Controls.Add(this.pnlSub[i]);
                 this.pnlSub[i].pbX.Image = null;
                 this.pnlSub[i].pbY.Image = null;
-                this.pnlSub[i].lsbErr.Controls.Clear();
+                this.pnlSub[i].lsbErr.Items.Clear();
                 this.pnlSub[i].lblNo.Text = "";
                 this.pnlSub[i].lblDay.Text = "";
                 this.pnlSub[i].lblNoImage.Visible = false;

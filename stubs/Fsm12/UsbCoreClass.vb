@@ -199,7 +199,8 @@ Namespace Fsm12
                 frame += 4
                 Thread.Sleep(100)
             End While
-            If id = streamId Then RaiseEvent StreamingTerminated(Me, EventArgs.Empty)
+            ' The stream's end is reported when stopped or unplugged, not when a new stream took over.
+            If streamId - id <= 1 Then RaiseEvent StreamingTerminated(Me, EventArgs.Empty)
         End Sub
 
         ' One camera view (portrait, as the program shows it): two fibers gap pixels apart, offset
