@@ -23,8 +23,9 @@ namespace DATACONNECTION.Tests
             Environment.CurrentDirectory = folder;
             // Mono's registry for the run, as start.sh seeds it: the Upgrade tab reads Common Startup.
             Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Path.Combine(folder, "registry"));
-            Microsoft.Win32.Registry.LocalMachine.CreateSubKey(@"SOFTWARE\Microsoft\Windows\CurrentVersion\Explorer\User Shell Folders")
-                .SetValue("Common Startup", Directory.CreateDirectory(Path.Combine(folder, "Startup")).FullName);
+            // Closed, so that Mono writes it out for the programs the tests start as well.
+            using (Microsoft.Win32.RegistryKey key = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(@"SOFTWARE\Microsoft\Windows\CurrentVersion\Explorer\User Shell Folders"))
+                key.SetValue("Common Startup", Directory.CreateDirectory(Path.Combine(folder, "Startup")).FullName);
             string definition = Path.Combine(Path.GetDirectoryName(typeof(TestHost).Assembly.Location), "definition.xml");
             if (File.Exists(definition))
                 File.Copy(definition, XMLTag.FILE_NAME, true);
@@ -44,6 +45,39 @@ namespace DATACONNECTION.Tests
             thread.Start();
             ready.WaitOne();
             context_ = context;
+
+            // The update server stand-in for the run; fsmdc.ini names it before any window asks it,
+            // and CancelDate has the user pass over what it lists, so no offer opens at start.
+            File.Copy(Path.Combine(Path.GetDirectoryName(typeof(TestHost).Assembly.Location), "UpdateServer.txt"), ServerData, true);
+            StartServer();
+            AppDomain.CurrentDomain.ProcessExit += (sender, e) => StopServer();
+            IniFile.SelnodorServerName.value = "http://127.0.0.1:" + serverPort_;
+            IniFile.cancelDate.value = "9999/12/31";
+        }
+
+        /// <summary>The update server stand-in's data file, read at every request.</summary>
+        public const string ServerData = "UpdateServer.txt";
+
+        private static int serverPort_;
+        private static System.Diagnostics.Process server_;
+
+        /// <summary>Starts the update server stand-in on a free loopback port, or again on the one it had.</summary>
+        public static void StartServer()
+        {
+            System.Diagnostics.ProcessStartInfo start = new System.Diagnostics.ProcessStartInfo(
+                Path.Combine(Path.GetDirectoryName(typeof(TestHost).Assembly.Location), "UpdateServer.exe"), serverPort_ + " " + ServerData);
+            start.UseShellExecute = false;
+            start.RedirectStandardOutput = true;
+            start.RedirectStandardError = true;
+            server_ = System.Diagnostics.Process.Start(start);
+            serverPort_ = new Uri(server_.StandardOutput.ReadLine().Substring("listening on ".Length)).Port;
+        }
+
+        public static void StopServer()
+        {
+            if (!server_.HasExited)
+                server_.Kill();
+            server_.WaitForExit();
         }
 
         private static FormMain main_;
