@@ -1,0 +1,130 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Windows.Forms;
+using Xunit;
+
+namespace DATACONNECTION.Tests
+{
+    /// <summary>The Memory tab's Splice Result and Camera Image pages with the simulated splicer.</summary>
+    public class MemoryTests
+    {
+        // The first control of type T under root, depth first, that matches.
+        internal static T Find<T>(Control root, Func<T, bool> match) where T : Control
+        {
+            foreach (Control control in root.Controls)
+            {
+                T found = control as T;
+                if (found == null || !match(found))
+                    found = Find(control, match);
+                if (found != null)
+                    return found;
+            }
+            return null;
+        }
+
+        // The splicer of the given data file plugged in, and the program ready for it.
+        internal static void Plug(string data)
+        {
+            File.WriteAllText("splicer.plugged", data);
+            Assert.True(TestHost.WaitFor(() => FsmUSBComm.isReady, 30000));
+        }
+
+        internal static void Unplug()
+        {
+            File.Delete("splicer.plugged");
+            Assert.True(TestHost.WaitFor(() => !FsmUSBComm.isAttached));
+        }
+
+        // A page of the Memory tab, shown as a user shows it.
+        private static T Page<T>(string caption) where T : TabPage
+        {
+            FormMain main = TestHost.Main;
+            return TestHost.Ui(() =>
+            {
+                TabControl tabs = main.Controls.OfType<TabControl>().First();
+                tabs.SelectedIndex = 0;
+                T page = Find<T>(tabs, p => p.Text == caption);
+                ((TabControl)page.Parent).SelectedTab = page;
+                return page;
+            });
+        }
+
+        [Theory]
+        [InlineData("splicer.txt", 3, 2, "0.35 dB|Large Angle|Large Loss", "0.35 dB")]
+        [InlineData("splicer-12r.txt", 8, 7, "4|0.01 dB|Large Loss", "0.01 dB")]
+        public void SpliceResultsDownloadARowARecordOrFiber(string data, int rows, int row, string cells, string red)
+        {
+            TabPageParameter page = Page<TabPageParameter>(FsmText.TAB_CAPTION_SPLICE_RESULT);
+            DataGridView grid = TestHost.Ui(() => Find<DataGridView>(page, g => true));
+            Plug(data);
+            try
+            {
+                TestHost.Ui(() => Find<Button>(page, b => b.Text == FsmText.BUTTON_DOWNLOAD_ALL_MEMORY).PerformClick());
+                Assert.True(TestHost.WaitFor(() => !FsmUSBComm.isBusy && grid.RowCount == rows));
+                string shown = TestHost.Ui(() => string.Join("|", grid.Rows[row].Cells.Cast<DataGridViewCell>()
+                    .Select(c => (string)c.Value).Where(v => cells.Split('|').Contains(v))));
+                Assert.Equal(cells, shown);
+                // The loss of a splice with error E03 is red; a record's first row is headed with its number.
+                Assert.Equal(DCVisual.GridCell.COLOR_FORE_MEM_ERR, TestHost.Ui(() =>
+                    grid.Rows[row].Cells.Cast<DataGridViewCell>().First(c => (string)c.Value == red).Style.ForeColor));
+                Assert.Equal("No.1", TestHost.Ui(() => grid.Rows[0].HeaderCell.Value));
+            }
+            finally
+            {
+                Unplug();
+            }
+        }
+
+        [Fact]
+        public void CameraImagesComeInNumberOrderWithNoImageWhereTheSplicerHasNone()
+        {
+            TabPageCameraImage page = Page<TabPageCameraImage>(FsmText.TAB_CAPTION_CAMERA_IMAGE);
+            TextBox numbers = TestHost.Ui(() => Find<TextBox>(page, t => true));
+            Button download = TestHost.Ui(() => Find<Button>(page, b => b.Text == FsmText.BUTTON_IMAGE_DOWNLOAD));
+            Plug("splicer.txt");
+            try
+            {
+                // Twice, as a user loads again: the second download shows what the first did.
+                for (int i = 0; i < 2; i++)
+                {
+                    TestHost.Ui(() => { numbers.Text = "3,1-2,2"; download.PerformClick(); });
+                    Assert.True(TestHost.WaitFor(() => !page.IsTransferring));
+                }
+                TabPageCameraImage.PicturePanel[] panels = TestHost.Ui(() => page.pnlPicture.Controls.Cast<TabPageCameraImage.PicturePanel>().ToArray());
+                Assert.Equal(new[] { "No 1", "No 2", "No 3" }, TestHost.Ui(() => panels.Select(p => p.lblNo.Text).ToArray()));
+                Assert.Equal("2024.05.01  10:21:04", TestHost.Ui(() => panels[1].lblDay.Text));
+                Assert.Equal(new object[] { "E02" }, TestHost.Ui(() => panels[1].lsbErr.Items.Cast<object>().ToArray()));
+                Assert.True(TestHost.Ui(() => panels[1].pbX.Image != null && panels[1].pbY.Image != null && !panels[1].lblNoImage.Visible));
+                Assert.True(TestHost.Ui(() => panels[2].pbX.Image == null && panels[2].lblNoImage.Visible));
+            }
+            finally
+            {
+                Unplug();
+            }
+        }
+
+        [Fact]
+        public void WrongImageNumbersAreReported()
+        {
+            TabPageCameraImage page = Page<TabPageCameraImage>(FsmText.TAB_CAPTION_CAMERA_IMAGE);
+            TextBox numbers = TestHost.Ui(() => Find<TextBox>(page, t => true));
+            Button download = TestHost.Ui(() => Find<Button>(page, b => b.Text == FsmText.BUTTON_IMAGE_DOWNLOAD));
+            Plug("splicer.txt");
+            try
+            {
+                // A character other than digits, '-' and ','; a reversed, an out-of-range, a three-part range; an empty part.
+                foreach (string input in new[] { "1;2", "3-1", "0", "2-101", "1-2-3", "1,,2" })
+                {
+                    TestHost.Post(() => { numbers.Text = input; download.PerformClick(); });
+                    Assert.EndsWith(input == "1;2" ? FsmText.ERROR_CANNOT_INPUT + "\";\"" : FsmText.ERROR_INPUT, TestHost.CloseModal());
+                    Assert.False(TestHost.Ui(() => page.IsTransferring));
+                }
+            }
+            finally
+            {
+                Unplug();
+            }
+        }
+    }
+}
