@@ -385,7 +385,7 @@ pictureBoxR.Image = null;
                 if (c.GetType() == typeof(PictureBox))
                 {
                     PictureBox p = (PictureBox)c;
-                    if (p.BorderStyle == BorderStyle.Fixed3D)
+                    if (p != sender && p.BorderStyle == BorderStyle.Fixed3D)
                     {
                         p.BorderStyle = BorderStyle.None;
                     }
@@ -397,6 +397,10 @@ pictureBoxR.Image = null;
 
         private void pBox_MouseLeave(object sender, EventArgs e)
         {
+            // Mono remakes a PictureBox's window when its border changes and reports a leave while
+            // the pointer stays on it; taking it (or re-raising the entered box) flips the border
+            // for ever.
+            if (((Control)sender).ClientRectangle.Contains(((Control)sender).PointToClient(Control.MousePosition))) return;
             ((PictureBox)sender).BorderStyle = BorderStyle.None;
         }
         #endregion Event Hanlder for Sheet Key Pictureboxes
