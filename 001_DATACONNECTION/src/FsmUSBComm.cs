@@ -26,6 +26,8 @@ namespace DATACONNECTION
         public static DelUsbAttach AttachUsbOnPcugMode;
         public static DelUsbAttach AttachUsbFirst;
         public static DelUsbTransfer transferUSB;
+        public static UsbFsm12ServerClass.ImageReceivedEventHandler imageReceived;
+        public static EventHandler liveVideoTerminated;
 
         #region lock
         private static bool isUpgradeMode_ = false;
@@ -144,6 +146,8 @@ namespace DATACONNECTION
             Control owner = Control.FromHandle(handle);
             UsbServer.Attached += (sender, e) => owner.BeginInvoke(new EventHandler(Usb_Attached), sender, e);
             UsbServer.Detached += (sender, e) => owner.BeginInvoke(new EventHandler(Usb_Detached), sender, e);
+            UsbServer.ImageReceived += imageReceived;
+            UsbServer.LiveVideoTerminated += liveVideoTerminated;
             usbAttachTimer_.Interval = USB_ATTACH_WAIT_INTERVAL;
             usbAttachTimer_.Tick += new System.EventHandler(usbAttachTimer_Tick);
         }
