@@ -46,7 +46,7 @@ namespace DATACONNECTION.Tests
             }
             finally
             {
-                MemoryTests.Unplug();
+                SettingTests.Unplug();
             }
         }
 

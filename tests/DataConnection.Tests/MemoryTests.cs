@@ -30,12 +30,6 @@ namespace DATACONNECTION.Tests
             Assert.True(TestHost.WaitFor(() => FsmUSBComm.isReady, 30000));
         }
 
-        internal static void Unplug()
-        {
-            File.Delete("splicer.plugged");
-            Assert.True(TestHost.WaitFor(() => !FsmUSBComm.isAttached));
-        }
-
         // A page of the Memory tab, shown as a user shows it.
         private static T Page<T>(string caption) where T : TabPage
         {
@@ -72,7 +66,7 @@ namespace DATACONNECTION.Tests
             }
             finally
             {
-                Unplug();
+                SettingTests.Unplug();
             }
         }
 
@@ -100,7 +94,7 @@ namespace DATACONNECTION.Tests
             }
             finally
             {
-                Unplug();
+                SettingTests.Unplug();
             }
         }
 
@@ -123,7 +117,7 @@ namespace DATACONNECTION.Tests
             }
             finally
             {
-                Unplug();
+                SettingTests.Unplug();
             }
         }
     }
