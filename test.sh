@@ -9,8 +9,17 @@ runner=tests/DataConnection.Tests/bin/Debug/net48/xunit.console.exe
 xvfb=""
 [ -n "${DISPLAY:-}" ] || xvfb="xvfb-run -a -s -screen\ 0\ 1280x1024x24"
 out=$(mktemp)
-eval $xvfb mono "\"$runner\"" tests/DataConnection.Tests/bin/Debug/net48/DataConnection.Tests.dll \
-    tests/Part.Tests/bin/Debug/net48/Part.Tests.dll -parallel none -noappdomain 2>&1 | tee "$out"
+# Mono 6.8 now and then dies in its own finalizer thread (a native double free) and may then hang
+# in its crash reporter: each run is cut off after 15 minutes, and a run that ends without its
+# summary is started again, three runs at most.
+export MONO_CRASH_NOFILE=1
+for attempt in 1 2 3; do
+    eval $xvfb timeout -s KILL 900 mono "\"$runner\"" tests/DataConnection.Tests/bin/Debug/net48/DataConnection.Tests.dll \
+        tests/Part.Tests/bin/Debug/net48/Part.Tests.dll -parallel none -noappdomain >"$out" 2>&1
+    cat "$out"
+    grep -q "GRAND TOTAL:" "$out" && break
+    echo "test run $attempt ended without its summary"
+done
 read -r total errors failed skipped < <(awk '/GRAND TOTAL:/ {print $3, $4, $5, $6}' "$out")
 rm -f "$out"
 if [ -z "${total:-}" ]; then echo "0 passed, 1 failed"; exit 1; fi
