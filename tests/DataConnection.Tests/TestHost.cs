@@ -37,15 +37,23 @@ namespace DATACONNECTION.Tests
             Control context = null;
             Thread thread = new Thread(() =>
             {
-                context = new Control();
-                context.CreateControl();
-                ready.Set();
+                try
+                {
+                    context = new Control();
+                    context.CreateControl();
+                }
+                finally
+                {
+                    ready.Set();
+                }
                 Application.Run();
             });
             thread.SetApartmentState(ApartmentState.STA);
             thread.IsBackground = true;
             thread.Start();
             ready.WaitOne();
+            if (context == null)
+                throw new InvalidOperationException("No window for the tests: is an X display (DISPLAY) open?");
             context_ = context;
 
             // The update server stand-in for the run; fsmdc.ini names it before any window asks it,
