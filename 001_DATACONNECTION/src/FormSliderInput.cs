@@ -1,5 +1,4 @@
 using System;
-using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
 
@@ -22,8 +21,8 @@ namespace DATACONNECTION
         private ParameterDefinition definition_;
         private string mode_;
         private int currentValue_;
+        private readonly int step_;
 
-        private IContainer components;
         private TrackBar trbValue;
         private Label lblValue;
         private Button btnOK;
@@ -34,9 +33,9 @@ namespace DATACONNECTION
             InitializeComponent();
             definition_ = definition;
             mode_ = mode;
-            int step = Math.Max(1, definition.increment);
+            step_ = Math.Max(1, definition.increment);
             trbValue.Minimum = 0;
-            trbValue.Maximum = Math.Max(0, (definition.max - definition.min) / step);
+            trbValue.Maximum = Math.Max(0, (definition.max - definition.min) / step_);
             trbValue.ValueChanged += new EventHandler(this.trbValue_ValueChanged);
             try
             {
@@ -50,7 +49,7 @@ namespace DATACONNECTION
             }
             if (GetShowFlag())
             {
-                trbValue.Value = (currentValue_ - definition.min) / step;
+                trbValue.Value = (currentValue_ - definition.min) / step_;
             }
             ShowValue();
         }
@@ -62,7 +61,7 @@ namespace DATACONNECTION
 
         private void trbValue_ValueChanged(object sender, EventArgs e)
         {
-            currentValue_ = definition_.min + trbValue.Value * Math.Max(1, definition_.increment);
+            currentValue_ = definition_.min + trbValue.Value * step_;
             ShowValue();
         }
 
@@ -72,15 +71,6 @@ namespace DATACONNECTION
         }
 
         #region コンポーネント
-
-        protected override void Dispose(bool disposing)
-        {
-            if (disposing && (components != null))
-            {
-                components.Dispose();
-            }
-            base.Dispose(disposing);
-        }
 
         private void InitializeComponent()
         {
