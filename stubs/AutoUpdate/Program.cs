@@ -22,8 +22,7 @@ namespace AutoUpdate
                     keys[text.Substring(0, text.IndexOf('=')).Trim()] = text.Substring(text.IndexOf('=') + 1).Trim();
             }
 
-            string value;
-            string record = keys.TryGetValue("State", out value) && value == "AutoUpdate"
+            string record = Key(keys, "State") == "AutoUpdate"
                 ? string.Format("update {0} ({1}) in {2} to version {3} from {4}{5}{6}", Key(keys, "ExecName"), Key(keys, "UtilCode"),
                     Key(keys, "DirProg"), Key(keys, "Version"), Key(keys, "Server"), Key(keys, "DirRemote"), Key(keys, "DownInfo"))
                 : "nothing to do: no State=AutoUpdate in [" + args[1] + "]";

@@ -350,9 +350,11 @@ Namespace Fsm12
                     If p.Length = size Then
                         Dim worn As String = Nothing            ' FLASH|WORN=n: sector n takes no more writes
                         Record("FLASH").TryGetValue("WORN", worn)
-                        For i As Integer = 0 To size - 1
-                            If worn <> CStr(n) Then flash(start + i) = flash(start + i) And p(i)   ' programming only clears bits
-                        Next
+                        If worn <> CStr(n) Then
+                            For i As Integer = 0 To size - 1
+                                flash(start + i) = flash(start + i) And p(i)   ' programming only clears bits
+                            Next
+                        End If
                         written(n) = p
                         status = 0
                     End If
@@ -377,14 +379,14 @@ Namespace Fsm12
                     Case &H20                                   ' write; the sector data follows
                         If size = 0 Then status = 1 Else awaitKey = "S" & p(3)
                     Case &H21                                   ' read
-                        If size > 0 Then Return flash.Skip(start).Take(size).ToArray()
+                        If size > 0 Then Return Bytes(start, size)
                         status = 1
                     Case &H30                                   ' verify against the data last written
-                        If size = 0 OrElse Not written.ContainsKey(p(3)) OrElse Not written(p(3)).SequenceEqual(flash.Skip(start).Take(size)) Then status = 1
+                        If size = 0 OrElse Not written.ContainsKey(p(3)) OrElse Not written(p(3)).SequenceEqual(Bytes(start, size)) Then status = 1
                     Case &H23                                   ' model
-                        Return flash.Skip(&H3AFFD0).Take(16).ToArray()
+                        Return Bytes(&H3AFFD0, 16)
                     Case &H24                                   ' version
-                        Return flash.Skip(&H3AFFE0).Take(16).ToArray()
+                        Return Bytes(&H3AFFE0, 16)
                     Case &HFF                                   ' restart: away a second, back in normal mode
                         upgrade = False
                         restartUntil = Date.Now.AddSeconds(1)
@@ -414,7 +416,14 @@ Namespace Fsm12
 
             ' Flash text up to its NUL, at most 16 bytes.
             Private Function FlashText(ByVal address As Integer) As String
-                Return New String(flash.Skip(address).Take(16).TakeWhile(Function(b) b <> 0).Select(Function(b) ChrW(b)).ToArray())
+                Return New String(Bytes(address, 16).TakeWhile(Function(b) b <> 0).Select(Function(b) ChrW(b)).ToArray())
+            End Function
+
+            ' A copy of size bytes of the flash from start.
+            Private Function Bytes(ByVal start As Integer, ByVal size As Integer) As Byte()
+                Dim part(size - 1) As Byte
+                Array.Copy(flash, start, part, 0, size)
+                Return part
             End Function
 
             ' Sector n's start and size: 0-62 are 64 KiB, 63-70 are 8 KiB from &H3F0000.
