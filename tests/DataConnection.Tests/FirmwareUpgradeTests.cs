@@ -61,16 +61,7 @@ namespace DATACONNECTION.Tests
             Button button = (Button)Find("btnUpgradeFromFile");
             Assert.True(TestHost.WaitFor(() => button.Enabled));
             TestHost.Post(() => button.PerformClick());
-            Form dialog = null;
-            Assert.True(TestHost.WaitFor(() => (dialog = Application.OpenForms.Cast<Form>().FirstOrDefault(f => f.Modal && f.Visible)) != null));
-            TestHost.Ui(() =>
-            {
-                Control[] all = dialog.Controls.Cast<Control>().ToArray();
-                for (int i = 0; i < all.Length; i++)
-                    all = all.Concat(all[i].Controls.Cast<Control>()).ToArray();
-                all.OfType<ComboBox>().First(box => box.DropDownStyle == ComboBoxStyle.DropDown).Text = file;
-                ((Button)dialog.AcceptButton).PerformClick();
-            });
+            TestHost.AnswerFileDialog(file);
             return TestHost.CloseModal();
         }
 

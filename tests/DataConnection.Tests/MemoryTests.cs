@@ -44,6 +44,16 @@ namespace DATACONNECTION.Tests
             });
         }
 
+        // The Camera Image page with its image number box and download button, the 12S plugged in.
+        private static TabPageCameraImage CameraImagePage(out TextBox numbers, out Button download)
+        {
+            TabPageCameraImage page = Page<TabPageCameraImage>(FsmText.TAB_CAPTION_CAMERA_IMAGE);
+            numbers = TestHost.Ui(() => Find<TextBox>(page, t => true));
+            download = TestHost.Ui(() => Find<Button>(page, b => b.Text == FsmText.BUTTON_IMAGE_DOWNLOAD));
+            Plug("splicer.txt");
+            return page;
+        }
+
         [Theory]
         [InlineData("splicer.txt", 3, 2, "0.35 dB|Large Angle|Large Loss", "0.35 dB")]
         [InlineData("splicer-12r.txt", 8, 7, "4|0.01 dB|Large Loss", "0.01 dB")]
@@ -73,10 +83,9 @@ namespace DATACONNECTION.Tests
         [Fact]
         public void CameraImagesComeInNumberOrderWithNoImageWhereTheSplicerHasNone()
         {
-            TabPageCameraImage page = Page<TabPageCameraImage>(FsmText.TAB_CAPTION_CAMERA_IMAGE);
-            TextBox numbers = TestHost.Ui(() => Find<TextBox>(page, t => true));
-            Button download = TestHost.Ui(() => Find<Button>(page, b => b.Text == FsmText.BUTTON_IMAGE_DOWNLOAD));
-            Plug("splicer.txt");
+            TextBox numbers;
+            Button download;
+            TabPageCameraImage page = CameraImagePage(out numbers, out download);
             try
             {
                 // Twice, as a user loads again: the second download shows what the first did.
@@ -101,10 +110,9 @@ namespace DATACONNECTION.Tests
         [Fact]
         public void WrongImageNumbersAreReported()
         {
-            TabPageCameraImage page = Page<TabPageCameraImage>(FsmText.TAB_CAPTION_CAMERA_IMAGE);
-            TextBox numbers = TestHost.Ui(() => Find<TextBox>(page, t => true));
-            Button download = TestHost.Ui(() => Find<Button>(page, b => b.Text == FsmText.BUTTON_IMAGE_DOWNLOAD));
-            Plug("splicer.txt");
+            TextBox numbers;
+            Button download;
+            TabPageCameraImage page = CameraImagePage(out numbers, out download);
             try
             {
                 // A character other than digits, '-' and ','; a reversed, an out-of-range, a three-part range; an empty part.
