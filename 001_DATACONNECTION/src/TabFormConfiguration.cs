@@ -195,8 +195,9 @@ namespace DATACONNECTION
                 MessageBox.Show("Read Error of Configuration Code", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error);
                 return;
             }
-            // The transfer stays open for the whole worker run. It is closed in
-            // RunWorkerCompleted.
+            // The transfer stays open for the whole worker run, and the button stays disabled, so
+            // no second send starts on the busy worker. Both are undone in RunWorkerCompleted.
+            btnConfig.Enabled = false;
             FsmUSBComm.StartTransfer();
 
             backGroundConfig.RunWorkerAsync();
@@ -247,6 +248,7 @@ namespace DATACONNECTION
 
         	// Always called, whatever the outcome.
         	FsmUSBComm.EndTransfer();
+        	btnConfig.Enabled = true;
 		}
 
         private void FormConfiguration_FormClosing(object sender, System.Windows.Forms.FormClosingEventArgs e)

@@ -157,7 +157,12 @@ namespace DATACONNECTION
         /// </summary>
         private void disableButtonsDuringTransfer(bool isTransferring)
         {
-            btnDownload.Enabled = !IsTransferring;
+            // The transfer event may come from another thread, as the attach event does.
+            this.Invoke(new SetControl(() =>
+                {
+                    btnDownload.Enabled = !isTransferring;
+                }
+            ));
         }
 
         /// <summary>
@@ -297,7 +302,7 @@ namespace DATACONNECTION
             }
 
             string errMsg = "";
-            double dNumTest;
+            int dNumTest;
 
             ///入力形式のチェック
             for (int i = 0; i < inp.Length; i++)
@@ -329,11 +334,11 @@ namespace DATACONNECTION
                 {
                     //'-'でスプリット
                     num = paras[j].Split('-');
-                    // A range "a-b" needs both ends numeric, 1 <= a <= b <= _MaxEndNumber. "-5"
+                    // A range "a-b" needs both ends numeric (within int), 1 <= a <= b <= _MaxEndNumber. "-5"
                     // and "1--2" fail because they split into an empty end or three parts.
                     if (num.Length == 2)
                     {
-                        if (!Double.TryParse(num[0], out dNumTest) || !Double.TryParse(num[1], out dNumTest))
+                        if (!int.TryParse(num[0], out dNumTest) || !int.TryParse(num[1], out dNumTest))
                         {
                             errMsg = FsmText.ERROR_INPUT;
                         }
@@ -351,8 +356,9 @@ namespace DATACONNECTION
                     }
                     else if (num.Length == 1)
                     {
-                        pSt[j] = int.Parse(num[0]);
-                        pEn[j] = int.Parse(num[0]);
+                        // A number too long for an int leaves 0, which the range check refuses.
+                        int.TryParse(num[0], out pSt[j]);
+                        int.TryParse(num[0], out pEn[j]);
                         //番号が範囲内かチェック
                         if (1 > pSt[j] || pEn[j] > this._MaxEndNumber)
                         {
@@ -505,7 +511,8 @@ namespace DATACONNECTION
         private void backgrowndWokerDownload_RunWorkerCompleted(object sender, RunWorkerCompletedEventArgs e)
         {
             //注意文の出力
-            if (!(bool)e.Result)
+            // e.Error is tested first: after DoWork threw, reading e.Result throws as well.
+            if (e.Error != null || !(bool)e.Result)
             {
                 FsmText.ShowErrorMessage(FsmText.ERROR_SPLICER_NOT_READY, "Data Connection");
             }
@@ -751,8 +758,13 @@ namespace DATACONNECTION
             for (int i = 0; i < index; i++)
             {
                 this.pnlPicture.Controls.Add(this.pnlSub[i]);
+                // The previous download's bitmaps are released once no box shows them.
+                Image oldX = this.pnlSub[i].pbX.Image;
+                Image oldY = this.pnlSub[i].pbY.Image;
                 this.pnlSub[i].pbX.Image = null;
                 this.pnlSub[i].pbY.Image = null;
+                if (oldX != null) oldX.Dispose();
+                if (oldY != null) oldY.Dispose();
                 this.pnlSub[i].lsbErr.Items.Clear();
                 this.pnlSub[i].lblNo.Text = "";
                 this.pnlSub[i].lblDay.Text = "";
@@ -775,7 +787,7 @@ namespace DATACONNECTION
             {
                 this.pnlSub[i] = new PicturePanel();
                 pnlSub[i].SuspendLayout();
-                this.pnlSub[i].Name = "pnl" + String.Format("00", i.ToString());
+                this.pnlSub[i].Name = "pnl" + String.Format("{0:00}", i);
                 this.pnlSub[i].TabIndex = 9;
                 this.pnlSub[i].Size = new Size(681, 324);
 

@@ -86,10 +86,9 @@ Public Class UsbFsm12ServerClass
                     End Try
                 End If
                 data = System.Text.Encoding.UTF8.GetString(res, 0, res.Length)
-                ' The text is cut at the first NUL only when pos > 0. A reply whose first
-                ' character is NUL is returned whole, NUL included.
+                ' The text is cut at the first NUL, so a reply of NULs alone gives empty text.
                 pos = data.IndexOf(Chr(0))
-                If pos > 0 Then
+                If pos >= 0 Then
                     Return data.Substring(0, pos)
                 End If
                 Return data
@@ -170,6 +169,8 @@ Public Class UsbFsm12ServerClass
             End Try
         Else
             ErrorData.ErrorCode = Fsm12ErrorCode.EA_FSM12_ERROR_TIMEOUT
+            ' As in SendBinary, a timeout returns its nonzero code, which callers take as failure.
+            Return Fsm12ErrorCode.EA_FSM12_ERROR_TIMEOUT
         End If
     End Function
 

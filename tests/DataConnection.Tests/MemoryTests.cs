@@ -100,6 +100,11 @@ namespace DATACONNECTION.Tests
                 Assert.Equal(new object[] { "E02" }, TestHost.Ui(() => panels[1].lsbErr.Items.Cast<object>().ToArray()));
                 Assert.True(TestHost.Ui(() => panels[1].pbX.Image != null && panels[1].pbY.Image != null && !panels[1].lblNoImage.Visible));
                 Assert.True(TestHost.Ui(() => panels[2].pbX.Image == null && panels[2].lblNoImage.Visible));
+
+                // The cable pulled as a download starts: the missing reply is reported and the transfer ends.
+                TestHost.Ui(() => { download.PerformClick(); File.Delete("splicer.plugged"); System.Threading.Thread.Sleep(500); });
+                Assert.EndsWith(FsmText.ERROR_SPLICER_NOT_READY, TestHost.CloseModal());
+                Assert.True(TestHost.WaitFor(() => !page.IsTransferring));
             }
             finally
             {

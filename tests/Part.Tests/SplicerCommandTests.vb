@@ -60,5 +60,11 @@ Public Class SplicerCommandTests
         Assert.True(server.CommandAndSendBinary("?SETCONFIGFLUID", New Byte(1023) {}, 1024, 200))
         Assert.Equal("Received Unknown Response after Sending the Command", server.GetErrorHint)
         Assert.Empty(server.CommandAndReceiveBinary("?GETCONFIGFLUID", 200))
+        ' While another call waits for its answer, a send that can't have the device in time fails.
+        Dim waiting As New Thread(Sub() server.ReceiveText(1000))
+        waiting.Start()
+        Thread.Sleep(200)
+        Assert.NotEqual(0, server.SendText("$ENT", 100))
+        waiting.Join()
     End Sub
 End Class
