@@ -123,7 +123,12 @@ namespace DATACONNECTION
                 byte[] buffer2 = new byte[decompressBuffer.Length];
                 MemoryStream stream = new MemoryStream(byteArray);
                 System.IO.Compression.GZipStream stream2 = new System.IO.Compression.GZipStream(stream, System.IO.Compression.CompressionMode.Decompress);
-                int count = stream2.Read(buffer2, 0, buffer2.Length);
+                // Read may return less than there is, so it is called until the stream ends.
+                int count = 0, read;
+                while (count < buffer2.Length && (read = stream2.Read(buffer2, count, buffer2.Length - count)) > 0)
+                {
+                    count += read;
+                }
                 stream2.Close();
                 decompressBuffer = new byte[count];
                 Array.Copy(buffer2, 0, decompressBuffer, 0, count);

@@ -505,8 +505,8 @@ namespace DATACONNECTION
                 byte[] response = UsbServer_.ReceiveBinary(timeout);
 
                 // The device has to answer the command with exactly one byte before the payload is
-                // sent.
-                if (response.Length != 1)
+                // sent; no answer at all comes back as null.
+                if (response == null || response.Length != 1)
                 {
                     return true;
                 }

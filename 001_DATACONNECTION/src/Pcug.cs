@@ -169,14 +169,19 @@ namespace DATACONNECTION
         }
 
         /// <summary>
-        /// True means failure, and on failure the buffer is released. Every line has to be a valid
-        /// S-record with a correct checksum.
+        /// True means failure, and on failure the buffer is released. Every line but a blank one
+        /// has to be a valid S-record with a correct checksum.
         /// </summary>
         private bool CreateWriteRomData(ArrayList ROMDataLines)
         {
             foreach (string lineString in ROMDataLines)
             {
-                // An empty line throws here, because it has no first character.
+                // A blank line holds no record and is passed over.
+                if (lineString.Length == 0)
+                {
+                    continue;
+                }
+
                 if (lineString[0] != 'S')
                 {
                     errorMessage_ = "This file is not Motorola S Type.";
@@ -243,21 +248,22 @@ namespace DATACONNECTION
                         default:
                             throw new FormatException();
                     }
+
+                    // The count byte and every following byte, checksum included, must add up to
+                    // 0xFF in a wrapping byte. For example, with count 0x03, address 0x0000 and
+                    // checksum 0xFC: 3 + 0 + 0 + 0xFC = 0xFF.
+                    for (int lineChecksumEachCount = 0; lineChecksumEachCount < lineLength; lineChecksumEachCount++)
+                    {
+                        checksum += byte.Parse(lineString.Substring(lineChecksumEachCount * 2 + 2, 2), NumberStyles.HexNumber);
+                    }
                 }
-                catch (FormatException)
+                catch (Exception ex) when (ex is FormatException || ex is ArgumentOutOfRangeException)
                 {
+                    // A non-hex character or a record shorter than its count is not an S-record.
                     errorMessage_ = "This File is Not Motorola S Type.";
                     EnableROMBuffer(false);
 
                     return true;
-                }
-
-                // The count byte and every following byte, checksum included, must add up to 0xFF
-                // in a wrapping byte. For example, with count 0x03, address 0x0000 and checksum
-                // 0xFC: 3 + 0 + 0 + 0xFC = 0xFF.
-                for (int lineChecksumEachCount = 0; lineChecksumEachCount < lineLength; lineChecksumEachCount++)
-                {
-                    checksum += byte.Parse(lineString.Substring(lineChecksumEachCount * 2 + 2, 2), NumberStyles.HexNumber);
                 }
 
                 if (!checksum.Equals(byte.MaxValue))

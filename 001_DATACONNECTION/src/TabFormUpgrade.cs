@@ -385,8 +385,8 @@ namespace DATACONNECTION
 				lblVersion.Text = version;
 				lblDate.Text = date;
 				lblSize.Text = size;
+				Application.DoEvents();
 			}));
-			Application.DoEvents();
 		}
 
 		/// <summary>
@@ -529,6 +529,10 @@ namespace DATACONNECTION
 		/// <returns>端末が切断されていた場合は、true</returns>
 		private bool RenewStatus(EnUpgradeState state = EnUpgradeState.STATE_VOID)
 		{
+			// 情報取得のワーカーから呼ばれた時は、UIスレッドで処理する
+			if (InvokeRequired)
+				return (bool)Invoke((Func<bool>)(() => RenewStatus(state)));
+
 			if (upgradeState_.Equals(EnUpgradeState.STATE_INVALID_DISCONNECTION))
 			{
 				// 状態が無効に切断されたに変わっている時、すぐにアイドルに切り替えて
@@ -920,7 +924,7 @@ namespace DATACONNECTION
 			// 最後に開いたフォルダに記録
 			SavedConfiguration.DirectoryFirmware = Path.GetDirectoryName(fileName);
 
-			if (string.CompareOrdinal(pcug_.newFirmwareVersion, VersionManager.currentFirmwareVersion) <= 0)
+			if (VersionManager.CompareVersion(pcug_.newFirmwareVersion, VersionManager.currentFirmwareVersion) <= 0)
 			{
 				if (RenewStatus(EnUpgradeState.STATE_WAIT_USER_INPUT))
 				{
@@ -1019,7 +1023,10 @@ namespace DATACONNECTION
 				return;
 			}
 			if (RenewStatus(EnUpgradeState.STATE_WRITING_ROM))
+			{
+				FsmUSBComm.EndTransfer();
 				return;
+			}
 			bool ret = pcug_.DoUpgrade();
 			FsmUSBComm.EndTransfer();
 			if (ret)

@@ -107,7 +107,7 @@ namespace DATACONNECTION
             get
             {
                 if (!latestPcSoftware_.isChecked) return false;
-                return (string.CompareOrdinal(latestPcSoftware_.version, currentPcSoftwareVersion) > 0);
+                return (CompareVersion(latestPcSoftware_.version, currentPcSoftwareVersion) > 0);
             }
         }
         public static bool isNewerFirmwareFound
@@ -116,7 +116,7 @@ namespace DATACONNECTION
             {
                 if (!latestFirmware_.isChecked) return false;
                 if (currentFirmwareVersion_ == null || currentFirmwareVersion_.Equals("")) return false;
-                return string.CompareOrdinal(latestFirmware_.version, currentFirmwareVersion_) > 0;
+                return CompareVersion(latestFirmware_.version, currentFirmwareVersion_) > 0;
             }
         }
         public static bool isLatestFirmware
@@ -136,6 +136,31 @@ namespace DATACONNECTION
         public static string lastPcApllicationUpdateDate { get { return latestPcSoftware_.date; } }
 
         public static DelShowUpdateInformation ShowUpdateInformation;
+
+        /// <summary>
+        /// Compares versions such as "V1.20" or "1.0.0.0" part by part as numbers, the leading "V"
+        /// left out, so "V1.10" is newer than "V1.9". A part that is not a number compares the
+        /// whole strings ordinally.
+        /// </summary>
+        public static int CompareVersion(string left, string right)
+        {
+            string[] leftParts = (left ?? "").TrimStart('V').Split('.');
+            string[] rightParts = (right ?? "").TrimStart('V').Split('.');
+            for (int i = 0; i < Math.Max(leftParts.Length, rightParts.Length); i++)
+            {
+                int leftNumber = 0, rightNumber = 0;
+                if ((i < leftParts.Length && !int.TryParse(leftParts[i], out leftNumber))
+                    || (i < rightParts.Length && !int.TryParse(rightParts[i], out rightNumber)))
+                {
+                    return string.CompareOrdinal(left, right);
+                }
+                if (leftNumber != rightNumber)
+                {
+                    return leftNumber.CompareTo(rightNumber);
+                }
+            }
+            return 0;
+        }
 
         public static bool GetUpdateInformation(string xmlUrl)
         {

@@ -31,10 +31,12 @@ namespace DATACONNECTION.Tests
             return pcug;
         }
 
-        [Fact]
-        public void GoodRecordsGiveModelVersionAndChecksums()
+        [Theory]
+        [InlineData("")]
+        [InlineData("\r\n\r\n")]    // a blank line at the end
+        public void GoodRecordsGiveModelVersionAndChecksums(string end)
         {
-            string image = "S00600004844521B\n" + S3(0x073AFFD0, Field("12S")) + "\r\n" + S3(0x073AFFE0, Field("V1.10")) + "\n" + S3(0x07000000, new byte[] { 1, 2 });
+            string image = "S00600004844521B\n" + S3(0x073AFFD0, Field("12S")) + "\r\n" + S3(0x073AFFE0, Field("V1.10")) + "\n" + S3(0x07000000, new byte[] { 1, 2 }) + end;
             Pcug pcug = NewPcug();
             Assert.False(pcug.LoadMotFile(Encoding.ASCII.GetBytes(image), true));
             Assert.True(pcug.isDataReady);
@@ -47,6 +49,9 @@ namespace DATACONNECTION.Tests
         [Theory]
         [InlineData("S3090700000001020304FF")]
         [InlineData("X3090700000001020304EA")]
+        [InlineData("S30907000000010203G4E5")]    // not hex in the data
+        [InlineData("S309070000")]                // cut short
+        [InlineData("S30907000000E5")]            // shorter than its count
         public void BadChecksumOrNonSLineFails(string line)
         {
             Pcug pcug = NewPcug();

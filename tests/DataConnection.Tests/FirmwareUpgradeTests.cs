@@ -55,14 +55,14 @@ namespace DATACONNECTION.Tests
         }
 
         // Clicks "Install using an update file" and picks the file as a user does: its name typed
-        // into the open dialog, then Open. Returns the next message.
-        private static string UpgradeFromFile(string file)
+        // into the open dialog, then Open. Returns the next message, answered with the given result.
+        private static string UpgradeFromFile(string file, DialogResult answer = DialogResult.OK)
         {
             Button button = (Button)Find("btnUpgradeFromFile");
             Assert.True(TestHost.WaitFor(() => button.Enabled));
             TestHost.Post(() => button.PerformClick());
             TestHost.AnswerFileDialog(file);
-            return TestHost.CloseModal();
+            return TestHost.CloseModal(answer);
         }
 
         // Runs the test and puts back what a splicer's newer firmware rewrites (definition.xml).
@@ -95,6 +95,8 @@ namespace DATACONNECTION.Tests
             {
                 Plug("upgrade", "V9.00");
                 Assert.Contains(FsmText.MESSAGE_COMPARE_VERSION("V9.00", "V9.00"), UpgradeFromFile(Selnodor("V9.00")));
+                // V10.00 is newer than V9.00: offered (and declined here), not refused.
+                Assert.Contains(FsmText.MESSAGE_BEFORE_FIRMWARE_UPGRADE, UpgradeFromFile(Selnodor("V10.00"), DialogResult.Cancel));
                 File.WriteAllBytes("damaged.selnodor", File.ReadAllBytes(Selnodor("V9.10")).Take(60).ToArray());
                 Assert.Contains(FsmText.ERROR_FILE_EXTRACT, UpgradeFromFile(Path.GetFullPath("damaged.selnodor")));
 

@@ -36,6 +36,12 @@ namespace DATACONNECTION.Tests
                 Assert.True(TestHost.WaitFor(() => Status(main) == FsmText.LABEL_GETTING_INFORMATION));
                 Assert.True(TestHost.WaitFor(() => FsmUSBComm.isReady));
                 Assert.Equal("CONNECTED      ---   Model: 12S   Version: V1.10   Serial No.: S77   ---", TestHost.Ui(() => Status(main)));
+                // While another call waits on the splicer, a send that gets no answer in time fails.
+                System.Threading.Thread waiting = new System.Threading.Thread(() => FsmUSBComm.UsbServer.ReceiveText(1000));
+                waiting.Start();
+                System.Threading.Thread.Sleep(200);
+                Assert.True(FsmUSBComm.SendTextAndBinaryAndReceiveResponse("?SETCONFIGFLUID", new byte[1024], 100));
+                waiting.Join();
                 XmlDocument written = new XmlDocument();
                 written.Load(XMLTag.FILE_NAME);
                 Assert.Equal("V1.10", written.DocumentElement.GetAttribute("VersionS"));

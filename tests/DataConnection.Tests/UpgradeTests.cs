@@ -86,6 +86,13 @@ namespace DATACONNECTION.Tests
                 VersionManager.SetCurrentFirmwareVersion("");    // no splicer
                 Assert.False(VersionManager.isNewerFirmwareFound);
 
+                // Compared part by part as numbers: 10 is above 9, and above this program's version.
+                Serve("firmware.version=V1.20", "firmware.version=V10.00", "program.version=1.0.0.0", "program.version=10.0.0.0");
+                Assert.False(TestHost.Ui(() => VersionManager.GetUpdateInformation(url)));
+                Assert.True(VersionManager.isNewerPcSoftwareFound);
+                VersionManager.SetCurrentFirmwareVersion("V9.00");
+                Assert.True(VersionManager.isNewerFirmwareFound);
+
                 Serve();    // 1.0.0.0, below this program's version
                 Assert.False(TestHost.Ui(() => VersionManager.GetUpdateInformation(url)));
                 Assert.False(VersionManager.isNewerPcSoftwareFound);

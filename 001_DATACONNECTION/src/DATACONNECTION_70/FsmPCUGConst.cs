@@ -116,11 +116,11 @@ namespace DATACONNECTION_70
 			}
 			else if(127<=sectorNumber && sectorNumber<=FsmPCUGConst.SECTOR_PROGRAM_END)
 			{
-				// Sectors 127..134 are 8 KiB each, based at 0x7E0000. Sector 127 gives
-				// 0x7E0000..0x7E1FFF and sector 134 gives 0x7EE000..0x7EFFFF.
+				// Sectors 127..134 are 8 KiB each, based at 0x7F0000 right after sector 126. Sector
+				// 127 gives 0x7F0000..0x7F1FFF and sector 134 gives 0x7FE000..0x7FFFFF.
 				sectorInfo.sectorSize = 0x2000;
-				sectorInfo.startAddress = (sectorInfo.sectorSize * (uint)(sectorNumber-127)) + 0x7E0000;
-				sectorInfo.endAddress = (sectorInfo.sectorSize * (uint)(sectorNumber-127+1)) -1 +0x7E0000;
+				sectorInfo.startAddress = (sectorInfo.sectorSize * (uint)(sectorNumber-127)) + 0x7F0000;
+				sectorInfo.endAddress = (sectorInfo.sectorSize * (uint)(sectorNumber-127+1)) -1 +0x7F0000;
 				return false;
 			}
 			else
