@@ -217,12 +217,11 @@ namespace DATACONNECTION
 			bool isNewer = false;
 			switch (modelName) {
 				case "12S":
-					// Ordinal string comparison, so "10" sorts below "9"; versions must share a
-					// fixed-width format for this to mean newer.
-					isNewer = (String.CompareOrdinal(version, parameterVersionOf12S_) > 0);
+					// Compared part by part as numbers, so "V10.00" is newer than "V9.00".
+					isNewer = (VersionManager.CompareVersion(version, parameterVersionOf12S_) > 0);
 					break;
 				case "12R":
-					isNewer = (String.CompareOrdinal(version, parameterVersionOf12R_) > 0);
+					isNewer = (VersionManager.CompareVersion(version, parameterVersionOf12R_) > 0);
 					break;
 			}
 			return isNewer;

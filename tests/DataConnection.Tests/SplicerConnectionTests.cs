@@ -29,13 +29,19 @@ namespace DATACONNECTION.Tests
         {
             FormMain main = TestHost.Main;
             byte[] definition = File.ReadAllBytes(XMLTag.FILE_NAME);
-            File.WriteAllText("newer.txt", "INF|MODELNAME=12S|FIRMVER=V1.10|SERNUM=S77|LICENSEDAREA=WORLD\nSPLINITIAL-SM|ARCTIME=2300\n");
+            // Definitions of V9.00, a splicer of V10.00: newer, part by part.
+            XmlDocument older = new XmlDocument();
+            older.Load(XMLTag.FILE_NAME);
+            older.DocumentElement.SetAttribute("VersionS", "V9.00");
+            older.Save(XMLTag.FILE_NAME);
+            FsmParam.DefineAllParametersFromFile();
+            File.WriteAllText("newer.txt", "INF|MODELNAME=12S|FIRMVER=V10.00|SERNUM=S77|LICENSEDAREA=WORLD\nSPLINITIAL-SM|ARCTIME=2300\n");
             File.WriteAllText("splicer.plugged", Path.GetFullPath("newer.txt"));
             try
             {
                 Assert.True(TestHost.WaitFor(() => Status(main) == FsmText.LABEL_GETTING_INFORMATION));
                 Assert.True(TestHost.WaitFor(() => FsmUSBComm.isReady));
-                Assert.Equal("CONNECTED      ---   Model: 12S   Version: V1.10   Serial No.: S77   ---", TestHost.Ui(() => Status(main)));
+                Assert.Equal("CONNECTED      ---   Model: 12S   Version: V10.00   Serial No.: S77   ---", TestHost.Ui(() => Status(main)));
                 // While another call waits on the splicer, a send that gets no answer in time fails.
                 System.Threading.Thread waiting = new System.Threading.Thread(() => FsmUSBComm.UsbServer.ReceiveText(1000));
                 waiting.Start();
@@ -44,7 +50,7 @@ namespace DATACONNECTION.Tests
                 waiting.Join();
                 XmlDocument written = new XmlDocument();
                 written.Load(XMLTag.FILE_NAME);
-                Assert.Equal("V1.10", written.DocumentElement.GetAttribute("VersionS"));
+                Assert.Equal("V10.00", written.DocumentElement.GetAttribute("VersionS"));
                 Assert.Equal("2300", written.SelectSingleNode("//ParameterGroup[@Model='12S'][@Identifier='SPL']/Parameter[@Identifier='ARCTIME']/InitialValue[@Mode='SM']").InnerText);
 
                 Unplug(main);
