@@ -221,7 +221,7 @@ namespace DATACONNECTION
         }
         /// <summary>
         /// The Tag selects the action, not the Text: only the exact tag "Configuration" starts a
-        /// config download; any other tag saves to file.
+        /// config download; any other tag saves to file. The two alternate click by click.
         /// </summary>
         private void btnConfig_Click(object sender, EventArgs e)
         {
@@ -234,7 +234,7 @@ namespace DATACONNECTION
             else
             {
                 btnConfig.Text = "Configuration";
-                btnConfig.Tag = "";
+                btnConfig.Tag = "Configuration";
                 buttonSave_Click(null, null);
             }
         }
@@ -481,10 +481,13 @@ namespace DATACONNECTION
 
         /// <summary>
         /// Drives Upload All one step per callback: the three tabs in turn, then step 3 ends the
-        /// transfer. Config blocks are not uploaded. The argument is not read.
+        /// transfer. Config blocks are not uploaded. A true argument (a tab failed) goes straight to
+        /// step 3.
         /// </summary>
         void frm_UploadCompleated(bool f)
         {
+            if (f)
+                count = 3;
             ButtonEnable(false);
             switch (count++)
             {                
@@ -605,7 +608,7 @@ namespace DATACONNECTION
                 || receive_buffer.Length != size)
             {
                 FsmParam.ResetConfig();
-                FrmConfig.btnConfig.Enabled = false;
+                this.Invoke(new DelTouchControl(() => { FrmConfig.btnConfig.Enabled = false; }));
                 return false;
             }
 
@@ -836,9 +839,13 @@ namespace DATACONNECTION
 
             byte[] str = (byte[])e.Result;
             byte[] compressedData = new byte[0];
-            // A true return is treated as failure and nothing is written.
+            // A true return is treated as failure: nothing is written and the failure is shown.
             if (Compress.GZipCompress(str, ref compressedData))
             {
+                FsmText.ShowErrorMessage(FsmText.MESSAGE_FAILURE, "Data Connection");
+                ButtonEnable(true);
+                FsmUSBComm.EndTransfer();
+                ProgressBarEnd();
                 return;
             }
 
@@ -1045,7 +1052,8 @@ namespace DATACONNECTION
             // earlier download are not mixed with the file.
             if (settingSpliceMode != null)
             {
-                FrmSpliceMode.SetStringSetting(settingSpliceMode);
+                if (FrmSpliceMode.SetStringSetting(settingSpliceMode))
+                    return;
             }
             else
             {
@@ -1062,7 +1070,8 @@ namespace DATACONNECTION
 
             if (settingHeaterMode != null)
             {
-                FrmHeaterMode.SetStringSetting(settingHeaterMode);
+                if (FrmHeaterMode.SetStringSetting(settingHeaterMode))
+                    return;
             }
             else
             {
@@ -1079,7 +1088,8 @@ namespace DATACONNECTION
 
             if (settingUtility != null)
             {
-                FrmUtility.SetStringSetting(settingUtility);
+                if (FrmUtility.SetStringSetting(settingUtility))
+                    return;
             }
             else
             {
@@ -1182,8 +1192,9 @@ namespace DATACONNECTION
         private void BackgroundLoad_RunWorkerCompleted(object sender, System.ComponentModel.RunWorkerCompletedEventArgs e)
         {
             // Result codes: 0 success, 1 unreadable file, missing information or identity
-            // mismatch, -1 a config block rejected. Agents always get the file-open message.
-            if ((int)e.Result != 0)
+            // mismatch, -1 a config block rejected; a damaged block that throws in the worker
+            // leaves no Result and is reported as -1. Agents always get the file-open message.
+            if (e.Error != null || (int)e.Result != 0)
             {
                 ButtonEnable(true);
                 FsmUSBComm.EndTransfer();
@@ -1195,7 +1206,7 @@ namespace DATACONNECTION
                     return;
                 }
 
-                if ((int)e.Result == 1)
+                if (e.Error == null && (int)e.Result == 1)
                 {
                     FsmText.ShowErrorMessage(FsmText.ERROR_FILE_OPEN, "Data Connection");
                 }

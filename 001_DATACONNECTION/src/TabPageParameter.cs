@@ -671,13 +671,13 @@ namespace DATACONNECTION
             int max;
             
             // The first row header gives the first memory number; for mass data only the first row
-            // of each record has a header, so the last one is searched among the final four rows.
+            // of each record has a header, so the last one is searched upwards from the last row.
             min = int.Parse(((string)DGridViewSettings.Rows[0].HeaderCell.Value).Replace(NUMBERING, ""));
             max = min;
 
-            // Up to four trailing rows are checked because a mass record spreads over several rows
-            // with no header; if none of them has one, max stays equal to min.
-            for (int i = 0; i < 4; i++)
+            // The rows are checked from the last one up because a mass record spreads over one row
+            // a fiber, all but its first with no header.
+            for (int i = 0; i < DGridViewSettings.RowCount; i++)
             {
                 if (DGridViewSettings.Rows[DGridViewSettings.RowCount - 1 - i].HeaderCell.Value != null)
                 {
@@ -1120,10 +1120,10 @@ namespace DATACONNECTION
                                 break;
                             }
                             // On 12R the downloaded fiber type has the fiber count appended (see
-                            // AddFiberCount), so a single trailing digit is stripped before
-                            // sending it back.
+                            // AddFiberCount), so its one or two trailing digits are stripped
+                            // before sending it back.
                             if(modelName_ == "12R" && definition.identifier == ID_FIBERTYPE)
-                                sendStr += "|" + definition.identifier + "=" + Regex.Replace(definition.ReplaceTextToCommand((string)cell.Value, fibermode), @"\d$", "");
+                                sendStr += "|" + definition.identifier + "=" + Regex.Replace(definition.ReplaceTextToCommand((string)cell.Value, fibermode), @"\d{1,2}$", "");
                             else
                             {
                                 // Same rule as in ConvertValuesToStringStd: a repeated identifier
@@ -1178,14 +1178,14 @@ namespace DATACONNECTION
                 progressEnd();
                 FsmUSBComm.EndTransfer();
                 enableInputItems(true);
-                OnUploadCompleated(true);
+                OnUploadCompleated(false);
                 return;
             }
 
             progressEnd();
             FsmUSBComm.EndTransfer();
             enableInputItems(true);
-            OnUploadCompleated(false);
+            OnUploadCompleated(true);
         }
 
 
@@ -1281,7 +1281,12 @@ namespace DATACONNECTION
                 progressEnd();
                 return;
             }
-            SetStringSetting(tmpDataStrings_[0]);
+            if (SetStringSetting(tmpDataStrings_[0]))
+            {
+                FsmText.ShowErrorMessage(FsmText.ERROR_FILE_NOT_PROPER, "Data Connection");
+                enableInputItems(true);
+                return;
+            }
             startOfData = pnlIndex.StartNumber;
             endOfData = pnlIndex.EndNumber;
             FsmUSBComm.EndTransfer();
@@ -1296,6 +1301,7 @@ namespace DATACONNECTION
             int col_max;
             int fileCount = 0;
 
+            completed = false;
             BackgroundWorkerExcel.WorkerReportsProgress = true;
             // Same split as btnExcel_Click: file n holds columns n*255 up to the next 255; the
             // last file gets the remainder.
@@ -1452,8 +1458,8 @@ namespace DATACONNECTION
 
             if (pnlIndex.IsEnable)
             {
-                startNumber = this.startOfData.ToString();
-                endNumber = this.endOfData.ToString();
+                startNumber = pnlIndex.StartNumber.ToString();
+                endNumber = pnlIndex.EndNumber.ToString();
             }
             else
             {
@@ -1570,7 +1576,8 @@ namespace DATACONNECTION
         #endregion
 
         #region loading setting
-        public void SetStringSetting(string s)
+        // Returns true when the string is damaged; the grid is then left as it was.
+        public bool SetStringSetting(string s)
         {
             string[] w;
 
@@ -1592,7 +1599,7 @@ namespace DATACONNECTION
             {
                 FsmUSBComm.EndTransfer();
                 this.Invoke(progressEnd);
-                return;
+                return true;
             }
 
             // All four keys must be present; SearchString returns null otherwise. Only Model, SN
@@ -1602,7 +1609,7 @@ namespace DATACONNECTION
             {
                 FsmUSBComm.EndTransfer();
                 this.Invoke(progressEnd);
-                return;
+                return true;
             }
 
             string tmpModelName = w[0];
@@ -1618,7 +1625,7 @@ namespace DATACONNECTION
             {
                 FsmUSBComm.EndTransfer();
                 this.Invoke(progressEnd);
-                return;
+                return true;
             }
             
             startOfData = tmpStartOfData;
@@ -1650,6 +1657,7 @@ namespace DATACONNECTION
                 tmpDataStrings_[0] = vv[1];
             }
             this.Invoke(new Action<string>(SetDateGrid), tmpModelName);
+            return false;
         }
         #endregion
 

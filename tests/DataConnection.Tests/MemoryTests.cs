@@ -128,5 +128,40 @@ namespace DATACONNECTION.Tests
                 SettingTests.Unplug();
             }
         }
+
+        [Fact]
+        public void AMassMemoryIsSavedWholeAndAnExportThatCannotWriteIsReported()
+        {
+            TabPageParameter page = Page<TabPageParameter>(FsmText.TAB_CAPTION_SPLICE_RESULT);
+            // A last record of eight fibers spreads over more than four rows.
+            SettingTests.Plug("mass.txt", SettingTests.Shipped("splicer-12r.txt") + "MEM|DATE=2024/06/11|TIME=09:00:00|FIBERTYPE=SM8|SLEEVETYPE=40MMR|"
+                + string.Join("|", new[] { "LOSS", "ANGLEL", "ANGLER", "GAP", "OFFSET", "ARCPOWER", "ERR" }.Select(k => k + "=" + string.Join(",", Enumerable.Repeat(k == "ERR" ? "E02" : "0", 8)))) + "\n");
+            try
+            {
+                SettingTests.Click(page, 1);
+                SettingTests.Done();
+                File.Delete("mass.12r");
+                SettingTests.Click(page, 3);
+                TestHost.AnswerFileDialog(Path.GetFullPath("mass.12r"));
+                SettingTests.Done();
+                byte[] text = new byte[10240000];
+                Assert.False(Compress.GZipDecompress(File.ReadAllBytes("mass.12r"), ref text));
+                Assert.Contains("|SN=1|EN=3", System.Text.Encoding.ASCII.GetString(text));
+
+                // An export to a file held open elsewhere writes nothing and says so.
+                using (File.Open("held.xls", FileMode.Create, FileAccess.ReadWrite, FileShare.None))
+                {
+                    SettingTests.Click(page, 4);
+                    TestHost.AnswerFileDialog(Path.GetFullPath("held.xls"));
+                    Assert.Contains(FsmText.MESSAGE_OVERWRITE_FILE, TestHost.CloseModal());
+                    Assert.Contains(FsmText.MESSAGE_FAILURE, TestHost.CloseModal());
+                    SettingTests.Done();
+                }
+            }
+            finally
+            {
+                SettingTests.Unplug();
+            }
+        }
     }
 }

@@ -13,6 +13,7 @@ namespace DATACONNECTION.Tests
     public class SettingTests
     {
         internal const string S12 = "INF|MODELNAME=12S|FIRMVER=V1.00|SERNUM=S1|LICENSEDAREA=WORLD\n";
+        const string Uty = "UTY|LANGUAGE=ENGLISH|OPENTITLE1=SPLICER|OPENTITLE2=WELCOME|SLEEPTIME=10|BRIGHTNESS=Std|MAINTENANCEDATE=20240101\n";
 
         // Plugs in a splicer with the given data (kept in file) and waits until the program is connected.
         internal static void Plug(string file, string data)
@@ -196,16 +197,19 @@ namespace DATACONNECTION.Tests
                 Assert.Equal("WELCOME", Cell(uty, "UTY", "OPENTITLE2", 0));
                 byte[] lens = FsmParam.LensCompYHBytBuf;
 
-                // Save All, then a changed cell and blocks are put back by Open All.
+                // Save All with the heater modes narrowed to 2-3, then a changed cell and blocks are put back by Open All.
+                Range(heat, "2", "3");
                 Click(AgentModeTests.Field<Button>(setting, "btnSaveAll"));
                 TestHost.AnswerFileDialog(Path.GetFullPath("all.12s"));
                 Assert.Contains(FsmText.MESSAGE_SUCCESS, TestHost.CloseModal());
-                TestHost.Ui(() => Grid(heat)[0, Row("12S", "HEAT", "MODETITLE2")].Value = "CHANGED");
+                TestHost.Ui(() => Grid(heat)[1, Row("12S", "HEAT", "MODETITLE2")].Value = "CHANGED");
                 FsmParam.ResetConfig();
                 Click(AgentModeTests.Field<Button>(setting, "btnLoadAll"));
                 TestHost.AnswerFileDialog(Path.GetFullPath("all.12s"));
                 Assert.Contains(FsmText.MESSAGE_SUCCESS, TestHost.CloseModal());
-                Assert.Equal("STANDARD", Cell(heat, "HEAT", "MODETITLE2", 0));
+                Assert.Equal("SLIM", Cell(heat, "HEAT", "MODETITLE2", 0));
+                Assert.Equal(new[] { "No.2", "No.3" }, TestHost.Ui(() => Grid(heat).Columns.Cast<DataGridViewColumn>().Select(c => c.HeaderText).ToArray()));
+                Assert.Equal(new[] { "40mmS", "BLANK" }, Enumerable.Range(0, 2).Select(c => Cell(heat, "HEAT", "SLEEVETYPE", c)));
                 Assert.Equal(lens, FsmParam.LensCompYHBytBuf);
 
                 // Excel All: one workbook, a sheet a page; hidden rows are left empty.
@@ -229,6 +233,17 @@ namespace DATACONNECTION.Tests
                 Assert.Contains(FsmText.MESSAGE_OVERWRITE_SPLICER_SETTINGS, TestHost.CloseModal());
                 Done();
                 Assert.Equal("%UTY|OPENTITLE2=HELLO", FsmUSBComm.SendTextAndReceiveText("%UTY|OPENTITLE2", 1000));
+
+                // A file whose config block is not hex is not opened.
+                byte[] text = new byte[10240000], damaged = null;
+                Assert.False(Compress.GZipDecompress(File.ReadAllBytes("all.12s"), ref text));
+                Compress.GZipCompress(System.Text.Encoding.ASCII.GetBytes(System.Text.Encoding.ASCII.GetString(text).TrimEnd('\0')
+                    .Replace("\0Secret\0Info\0Info\0Value", "\0Secret\0Info\0Info\0ValueZZ")), ref damaged);
+                File.WriteAllBytes("damaged.12s", damaged);
+                Click(AgentModeTests.Field<Button>(setting, "btnLoadAll"));
+                TestHost.AnswerFileDialog(Path.GetFullPath("damaged.12s"));
+                Assert.Contains(FsmText.MESSAGE_FAILURE, TestHost.CloseModal());
+                Done();
 
                 // A normal user saves and exports only with all eight config blocks whole; an agent without them.
                 FsmParam.LensCompYHBytBuf = new byte[10239];
@@ -257,19 +272,20 @@ namespace DATACONNECTION.Tests
             Assert.Null(uty[Row("12S", "UTY", "SLEEPTIME")].value);
             Assert.True(uty.SetValues(""));
 
-            Plug("r12.txt", Shipped("splicer-12r.txt") + "SPLINITIAL-MM-4|ARCTIME=1234\nSPLINITIAL-GI-4|ARCTIME=3333\n");
+            Plug("r12.txt", Shipped("splicer-12r.txt") + "SPLINITIAL-MM-4|ARCTIME=1234\nSPLINITIAL-GI-4|ARCTIME=3333\nSPL-3|FIBERTYPE=SM|FIBERCOUNT=12|MODETITLE1=SM12\n");
             ParameterCollection spl = (ParameterCollection)FsmParam.parametersTable12R["SPL"];
             try
             {
                 // The fiber count joins the fiber type on the way in and leaves it on the way out.
-                Range(page, "1", "2");
+                Range(page, "1", "3");
                 Click(page, 1);
                 Done();
-                Assert.Equal(new[] { "SM4", "SM8" }, Enumerable.Range(0, 2).Select(c => Cell(page, "SPL", "FIBERTYPE", c)));
+                Assert.Equal(new[] { "SM4", "SM8", "SM12" }, Enumerable.Range(0, 3).Select(c => Cell(page, "SPL", "FIBERTYPE", c)));
                 Click(page, 0);
                 TestHost.CloseModal();
                 Done();
                 Assert.Equal("%SPL-2|FIBERTYPE=SM|FIBERCOUNT=8", FsmUSBComm.SendTextAndReceiveText("%SPL-2|FIBERTYPE|FIBERCOUNT", 1000));
+                Assert.Equal("%SPL-3|FIBERTYPE=SM|FIBERCOUNT=12", FsmUSBComm.SendTextAndReceiveText("%SPL-3|FIBERTYPE|FIBERCOUNT", 1000));
 
                 // Initial values of each fiber type (SM4 asked as SM-4); a JAPAN splicer has no MM types.
                 Assert.False(spl.UpdateInitialValue());
@@ -288,7 +304,7 @@ namespace DATACONNECTION.Tests
         [Fact]
         public void MistakesAreReported()
         {
-            Plug("mistakes.txt", S12);
+            Plug("mistakes.txt", S12 + Uty);
             try
             {
                 foreach (string[] mistake in new[] {
@@ -317,6 +333,18 @@ namespace DATACONNECTION.Tests
                 TestHost.CloseModal();
                 Assert.Contains(FsmText.ERROR_SPLICER_NOT_READY, TestHost.CloseModal());
                 Done();
+
+                // Upload All stops at the refused page: the utility page is not written after it.
+                TestHost.Ui(Page(0).ClearGrid);
+                TabPageParameter uty = Page(2);
+                Click(uty, 1);
+                Done();
+                TestHost.Ui(() => Grid(uty)[0, Row("12S", "UTY", "OPENTITLE2")].Value = "HELLO");
+                Click(AgentModeTests.Field<Button>(Setting(uty), "btnUploadAll"));
+                TestHost.CloseModal();
+                Assert.Contains(FsmText.ERROR_SPLICER_NOT_READY, TestHost.CloseModal());
+                Done();
+                Assert.Equal("%UTY|OPENTITLE2=WELCOME", FsmUSBComm.SendTextAndReceiveText("%UTY|OPENTITLE2", 1000));
 
                 // Modes read from a 12R are not written to a 12S, page by page or all at once.
                 Unplug();
