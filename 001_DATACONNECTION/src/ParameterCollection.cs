@@ -174,8 +174,8 @@ namespace DATACONNECTION
 				string command = getCommand + "INITIAL-";
 				if (identifier == "SPL") {
 					// Splits a trailing one or two digits off with a hyphen, e.g. "SM1" becomes
-					// "SM-1".
-					command += Regex.Replace(fiberType, @"(.*)(\d){1,2}$", "$1-$2");
+					// "SM-1" and "SM12" "SM-12".
+					command += Regex.Replace(fiberType, @"(.*?)(\d{1,2})$", "$1-$2");
 				}
 				if (identifier == "HEAT") {
 					// Upper-cases the unit after up to three digits, e.g. "40mm" becomes "40MM".

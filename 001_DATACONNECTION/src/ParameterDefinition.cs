@@ -170,6 +170,7 @@ namespace DATACONNECTION
             clone.nameJp_ = nameJp_;
             clone.type_ = type_;
             clone.unit_ = unit_;
+            clone.sleeveTable_ = (Hashtable)sleeveTable_.Clone();
             if (valueListTable_ != null)
             {
                 clone.valueListTable_ = (Hashtable)valueListTable_.Clone();
@@ -223,6 +224,23 @@ namespace DATACONNECTION
             sleeveTable_["28MMF"] = "28mmS";
             sleeveTable_["45MMF"] = "45mmS";
 
+        }
+
+        /// <summary>
+        /// Looks a display text up in the sleeve table. "60mmS" gives the shorter code "60MM"; a text
+        /// the table lacks has its "mm" upper-cased.
+        /// </summary>
+        private string SleeveTextToCode(string text)
+        {
+            string code = null;
+            foreach (DictionaryEntry sleeve in sleeveTable_)
+            {
+                if ((string)sleeve.Value == text && (code == null || ((string)sleeve.Key).Length < code.Length))
+                {
+                    code = (string)sleeve.Key;
+                }
+            }
+            return code != null ? code : Regex.Replace(text, ("([0-9]{1,3})mm"), "$1MM");
         }
         /// <summary>
         /// コンストラクタ(XmlFileの定義用)
@@ -416,6 +434,10 @@ namespace DATACONNECTION
 
             //ワードID
             identifier_ = param[0].Trim().ToUpper();
+            if (identifier == "SLEEVETYPE")
+            {
+                CreateSleeveTable();
+            }
             //ワード名
             name_ = param[1].Trim();
             //ワード説明：日本語表示
@@ -983,7 +1005,7 @@ namespace DATACONNECTION
                 case EnParamType.TYPE_ENUM:
                     if (identifier == "SLEEVETYPE")
                     {
-                        return Regex.Replace(text, ("([0-9]{1,3})mm"), "$1MM");
+                        return SleeveTextToCode(text);
                     }
                     String result;
                     try
@@ -1015,7 +1037,7 @@ namespace DATACONNECTION
             // "40mmS" becomes "40MMS".
             if (identifier == "SLEEVETYPE")
             {
-                return Regex.Replace(text, ("([0-9]{1,3})mm"), "$1MM");
+                return SleeveTextToCode(text);
             }
             // 入力タイプがストリング
             if (type == EnParamType.TYPE_STRING)
@@ -1100,8 +1122,8 @@ namespace DATACONNECTION
             {
                 // 値リスト毎にインデックスを取得
                 int index = Array.IndexOf(GetValueList(mode), text);
-                // インデックスを文字列に変換して返す
-                return index.ToString();
+                // インデックスを文字列に変換して返す(リストにない文字は空文字)
+                return index >= 0 ? index.ToString() : "";
             }
 
             // 数値
@@ -1126,6 +1148,10 @@ namespace DATACONNECTION
                     else if (text.IndexOf(plusStr) >= 0)
                     {
                         result = StrDecimalToInt(text.Replace(plusStr, ""));
+                    }
+                    else
+                    {
+                        result = StrDecimalToInt(text);
                     }
                 }
                 else if (splitList.Length >= 2)
@@ -1180,6 +1206,10 @@ namespace DATACONNECTION
                 else if (text.IndexOf(plusStr) >= 0)
                 {
                     result = StrDecimalToInt(text.Replace(plusStr, ""));
+                }
+                else
+                {
+                    result = StrDecimalToInt(text);
                 }
             }
             else if (splitList.Length >= 2)
@@ -1260,10 +1290,8 @@ namespace DATACONNECTION
             {
                 return Int32.Parse(value);
             }
-            // Removes the point rather than scaling, so the text must already carry exactly
-            // decimalPoint decimals: "12.34" gives 1234 for decimalPoint 2, but "12.3" gives 123,
-            // not 1230.
-            return Int32.Parse(value.Replace(".",""));
+            // Scales by decimalPoint places, so "12.3" and "12.30" both give 1230 for decimalPoint 2.
+            return Convert.ToInt32(Double.Parse(value) * Math.Pow(10, decimalPoint));
         }
 
         /// <summary>

@@ -217,13 +217,10 @@ namespace DATACONNECTION
         ///<param name="name">直下のタグからX値を取り出す</param>
         public static string GetValueFromName(XmlElement element, string name)
         {
-            // GetElementsByTagName searches all descendants, not just direct children, so a deeper
-            // tag with the same name can be returned if it comes first in document order.
-            XmlNodeList children = element.GetElementsByTagName(name);
-            if (children.Count > 0)
+            // Only direct children are searched; an empty element gives null.
+            XmlNodeList children = element.SelectNodes(name);
+            if (children.Count > 0 && children[0].FirstChild != null)
             {
-                // An empty element has no FirstChild, so this line throws rather than returning
-                // null.
                 return children[0].FirstChild.Value;
             }
             else
