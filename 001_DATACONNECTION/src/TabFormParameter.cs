@@ -827,23 +827,13 @@ namespace DATACONNECTION
         private void BackgroundSave_RunWorkerCompleted(object sender, System.ComponentModel.RunWorkerCompletedEventArgs e)
         {
             // isCompleted is used instead of Result because the early returns in DoWork leave
-            // Result unset.
-            if (!isCompleted)
+            // Result unset. A true return of the compression is a failure too: nothing is written
+            // and the failure is shown.
+            byte[] compressedData = new byte[0];
+            if (!isCompleted || Compress.GZipCompress((byte[])e.Result, ref compressedData))
             {                
                 FsmText.ShowErrorMessage(FsmText.MESSAGE_FAILURE, "Data Connection");
                 ButtonEnable(true);                
-                FsmUSBComm.EndTransfer();
-                ProgressBarEnd();
-                return;
-            }
-
-            byte[] str = (byte[])e.Result;
-            byte[] compressedData = new byte[0];
-            // A true return is treated as failure: nothing is written and the failure is shown.
-            if (Compress.GZipCompress(str, ref compressedData))
-            {
-                FsmText.ShowErrorMessage(FsmText.MESSAGE_FAILURE, "Data Connection");
-                ButtonEnable(true);
                 FsmUSBComm.EndTransfer();
                 ProgressBarEnd();
                 return;
