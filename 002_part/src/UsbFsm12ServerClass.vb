@@ -181,7 +181,7 @@ Public Class UsbFsm12ServerClass
                 Try
                     ' This drains the read pipe with a large read and a short timeout. Errors are
                     ' ignored because an empty pipe is the expected case.
-                    UsbFuncs.UsbCom.Read(UsbFuncs.DefaultBuf, &H96408, 100)
+                    UsbFuncs.UsbCom.Read(UsbFuncs.DefaultBuf, UsbFuncsClass.DefaultBufSize, 100)
                 Catch ex As Exception
                 End Try
                 Try
@@ -386,8 +386,6 @@ Public Class UsbFsm12ServerClass
     ''' </summary>
     Public Function CommandAndSendBinary(ByVal cmd As String, ByRef buf() As Byte, ByVal dataLength As Integer, Optional ByVal timeout As Integer = 1000) As Boolean Implements IUsbFsm12.CommandAndSendBinary
         Dim res As String
-        Dim cmdLength As Integer
-        cmdLength = Len(cmd)
         If UsbFuncs.MutexWaitOne(timeout) Then
             Try
                 ' If the command is not acknowledged, no data is sent, and ErrorHint keeps the
@@ -508,15 +506,13 @@ Public Class UsbFsm12ServerClass
         Dim ptr As IntPtr
         Dim len As Integer
         Dim i As Integer
-        Dim tmp As Object
 
         len = Marshal.SizeOf(GetType(Short))
         ptr = Marshal.AllocCoTaskMem(len)
         For i = 0 To len - 1
             Marshal.WriteByte(ptr, i, byteArray(position + len - 1 - i))
         Next
-        tmp = Marshal.PtrToStructure(ptr, GetType(Int16Field))
-        res = DirectCast(tmp, Int16Field)
+        res = DirectCast(Marshal.PtrToStructure(ptr, GetType(Int16Field)), Int16Field)
         Marshal.FreeCoTaskMem(ptr)
         Return res.Int16Value
     End Function
@@ -545,15 +541,13 @@ Public Class UsbFsm12ServerClass
         Dim ptr As IntPtr
         Dim len As Integer
         Dim i As Integer
-        Dim tmp As Object
 
         len = Marshal.SizeOf(GetType(Integer))
         ptr = Marshal.AllocCoTaskMem(len)
         For i = 0 To len - 1
             Marshal.WriteByte(ptr, i, byteArray(position + len - 1 - i))
         Next
-        tmp = Marshal.PtrToStructure(ptr, GetType(Int32Field))
-        res = DirectCast(tmp, Int32Field)
+        res = DirectCast(Marshal.PtrToStructure(ptr, GetType(Int32Field)), Int32Field)
         Marshal.FreeCoTaskMem(ptr)
         Return res.Int32Value
     End Function
@@ -581,15 +575,13 @@ Public Class UsbFsm12ServerClass
         Dim ptr As IntPtr
         Dim len As Integer
         Dim i As Integer
-        Dim tmp As Object
 
         len = Marshal.SizeOf(GetType(Long))
         ptr = Marshal.AllocCoTaskMem(len)
         For i = 0 To len - 1
             Marshal.WriteByte(ptr, i, byteArray(position + len - 1 - i))
         Next
-        tmp = Marshal.PtrToStructure(ptr, GetType(Int64Field))
-        res = DirectCast(tmp, Int64Field)
+        res = DirectCast(Marshal.PtrToStructure(ptr, GetType(Int64Field)), Int64Field)
         Marshal.FreeCoTaskMem(ptr)
         Return res.Int64Value
     End Function
@@ -617,15 +609,13 @@ Public Class UsbFsm12ServerClass
         Dim ptr As IntPtr
         Dim len As Integer
         Dim i As Integer
-        Dim tmp As Object
 
         len = Marshal.SizeOf(GetType(Single))
         ptr = Marshal.AllocCoTaskMem(len)
         For i = 0 To len - 1
             Marshal.WriteByte(ptr, i, byteArray(position + len - 1 - i))
         Next
-        tmp = Marshal.PtrToStructure(ptr, GetType(SingleField))
-        res = DirectCast(tmp, SingleField)
+        res = DirectCast(Marshal.PtrToStructure(ptr, GetType(SingleField)), SingleField)
         Marshal.FreeCoTaskMem(ptr)
         Return res.SingleValue
     End Function
@@ -652,15 +642,13 @@ Public Class UsbFsm12ServerClass
         Dim ptr As IntPtr
         Dim len As Integer
         Dim i As Integer
-        Dim tmp As Object
 
         len = Marshal.SizeOf(GetType(Double))
         ptr = Marshal.AllocCoTaskMem(len)
         For i = 0 To len - 1
             Marshal.WriteByte(ptr, i, byteArray(position + len - 1 - i))
         Next
-        tmp = Marshal.PtrToStructure(ptr, GetType(DoubleField))
-        res = DirectCast(tmp, DoubleField)
+        res = DirectCast(Marshal.PtrToStructure(ptr, GetType(DoubleField)), DoubleField)
         Marshal.FreeCoTaskMem(ptr)
         Return res.DoubleValue
     End Function
@@ -692,40 +680,40 @@ Public Class UsbFsm12ServerClass
         Return res
     End Function
     Public Function ReverseToDate(ByRef byteArray() As Byte, ByVal position As Integer) As String
-        Dim tmp As String = ""
+        Dim bitString As String = ""
         Dim i As Integer
         ' Six bytes become a 48-character bit string, most significant bit first. Each byte is
         ' padded to 8 digits so the fields line up.
         For i = 0 To 5
             Dim str As String = "00000000" & Convert.ToString(byteArray(position + i), 2)
-            tmp = tmp & Microsoft.VisualBasic.Right(str, 8)
+            bitString = bitString & Microsoft.VisualBasic.Right(str, 8)
         Next
         Dim minutes As Integer
         Dim hours As Integer
         Dim days As Integer
         Dim months As Integer
         Dim years As Integer
-        Dim str6 As String
+        Dim bits As String
         ' Mid is 1-based. Bits 1-6 are years, 7-12 minutes, 13-16 hours, 17-21 days, 22-26 months
         ' and 27-29 day_of_week. Bits 30-32 and 40-48 are not read. For example, a first byte of
         ' &H14 (00010100) gives years = 000101 = 5.
-        str6 = Microsoft.VisualBasic.Mid(tmp, 1, 6)
-        years = Convert.ToInt32(str6, 2)
-        str6 = Microsoft.VisualBasic.Mid(tmp, 7, 6)
-        minutes = Convert.ToInt32(str6, 2)
-        str6 = Microsoft.VisualBasic.Mid(tmp, 13, 4)
-        hours = Convert.ToInt32(str6, 2)
-        str6 = Microsoft.VisualBasic.Mid(tmp, 17, 5)
-        days = Convert.ToInt32(str6, 2)
-        str6 = Microsoft.VisualBasic.Mid(tmp, 22, 5)
-        months = Convert.ToInt32(str6, 2)
-        str6 = Microsoft.VisualBasic.Mid(tmp, 27, 3)
+        bits = Microsoft.VisualBasic.Mid(bitString, 1, 6)
+        years = Convert.ToInt32(bits, 2)
+        bits = Microsoft.VisualBasic.Mid(bitString, 7, 6)
+        minutes = Convert.ToInt32(bits, 2)
+        bits = Microsoft.VisualBasic.Mid(bitString, 13, 4)
+        hours = Convert.ToInt32(bits, 2)
+        bits = Microsoft.VisualBasic.Mid(bitString, 17, 5)
+        days = Convert.ToInt32(bits, 2)
+        bits = Microsoft.VisualBasic.Mid(bitString, 22, 5)
+        months = Convert.ToInt32(bits, 2)
+        bits = Microsoft.VisualBasic.Mid(bitString, 27, 3)
         Dim day_of_week As Integer
-        day_of_week = Convert.ToInt32(str6, 2)
+        day_of_week = Convert.ToInt32(bits, 2)
         ' Bits 33-39 give a 7-bit value from 0 to 127.
-        str6 = Microsoft.VisualBasic.Mid(tmp, 33, 7)
+        bits = Microsoft.VisualBasic.Mid(bitString, 33, 7)
         Dim fsMs As Integer
-        fsMs = Convert.ToInt32(str6, 2)
+        fsMs = Convert.ToInt32(bits, 2)
         ' The fields are joined in this order, not in bit order. The "00" format only pads, so a
         ' fsMs above 99 produces three digits and lengthens the string.
         Dim ret As String = _
@@ -736,7 +724,7 @@ Public Class UsbFsm12ServerClass
 #End Region
 #Region "Convert"
     Public Sub ConvertInt16(ByVal value As Short, ByRef byteArray() As Byte, ByVal offset As Integer)
-        Dim resByteArray(8) As Byte
+        Dim resByteArray As Byte()
         Dim len As Integer
         Dim i As Integer
         len = Marshal.SizeOf(GetType(Short))
@@ -763,7 +751,7 @@ Public Class UsbFsm12ServerClass
     ''' This works like ConvertInt16 with 4 bytes.
     ''' </summary>
     Public Sub ConvertInt32(ByVal value As Integer, ByRef byteArray() As Byte, ByVal offset As Integer)
-        Dim resByteArray(8) As Byte
+        Dim resByteArray As Byte()
         Dim len As Integer
         Dim i As Integer
         len = Marshal.SizeOf(GetType(Integer))
@@ -788,7 +776,7 @@ Public Class UsbFsm12ServerClass
     ''' This works like ConvertInt16 with 8 bytes.
     ''' </summary>
     Public Sub ConvertInt64(ByVal value As Long, ByRef byteArray() As Byte, ByVal offset As Integer)
-        Dim resByteArray(8) As Byte
+        Dim resByteArray As Byte()
         Dim len As Integer
         Dim i As Integer
         len = Marshal.SizeOf(GetType(Long))
@@ -813,7 +801,7 @@ Public Class UsbFsm12ServerClass
     ''' The 4 IEEE bytes of the single are written in reverse order.
     ''' </summary>
     Public Sub ConvertSingle(ByVal value As Single, ByRef byteArray() As Byte, ByVal offset As Integer)
-        Dim resByteArray(8) As Byte
+        Dim resByteArray As Byte()
         Dim len As Integer
         Dim i As Integer
         len = Marshal.SizeOf(GetType(Single))
@@ -838,7 +826,7 @@ Public Class UsbFsm12ServerClass
     ''' The 8 IEEE bytes of the double are written in reverse order.
     ''' </summary>
     Public Sub ConvertDouble(ByVal value As Double, ByRef byteArray() As Byte, ByVal offset As Integer)
-        Dim resByteArray(8) As Byte
+        Dim resByteArray As Byte()
         Dim len As Integer
         Dim i As Integer
         len = Marshal.SizeOf(GetType(Double))

@@ -70,13 +70,6 @@ Friend Class UsbFuncsClass
 
     Friend Function ReceiveBody(ByRef er As Fsm12ErrorReturnType, ByVal timeout As Integer) As Byte()
         Dim nb As Integer
-        Dim td As Int64
-        Dim tu As Int64
-
-        td = System.DateTime.Now.Ticks
-
-        ' 1 ms is 10,000 ticks, so 500 ms gives 5,000,000.
-        tu = timeout * 10000L
 
         nb = UsbCom.ReadAutoSized(DefaultBuf, DefaultBufSize, timeout)
 
@@ -106,12 +99,10 @@ Friend Class UsbFuncsClass
 
     Friend Function ReadBody(ByRef er As Fsm12ErrorReturnType, ByVal size As Integer, ByVal timeout As Integer) As Byte()
         Dim res As Integer
-        Dim td As Int64
-        Dim pp As ThreadPriority
-        td = System.DateTime.Now.Ticks
+        Dim savedPriority As ThreadPriority
 
         ' The saved priority is put back in Finally, even when an exception is thrown.
-        pp = Thread.CurrentThread.Priority
+        savedPriority = Thread.CurrentThread.Priority
         Try
             'DA NON SOPPRIMERE **************************************
             Thread.CurrentThread.Priority = ThreadPriority.Lowest    'per non compromettere le comunicazioni video in quanto si porta via il 100% della CPU
@@ -142,7 +133,7 @@ Friend Class UsbFuncsClass
             End If
         Finally
             'DA NON SOPPRIMERE ***************************
-            Thread.CurrentThread.Priority = pp   'MAI DEVE restare a livello Low!!!!!!!!!!!!!!!!!!!!!!!!! SEMPRE
+            Thread.CurrentThread.Priority = savedPriority   'MAI DEVE restare a livello Low!!!!!!!!!!!!!!!!!!!!!!!!! SEMPRE
             '*****************************
         End Try
         ' When size is 0 this makes an empty array, so a short or failed read without exceptions
