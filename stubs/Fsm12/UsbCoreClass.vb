@@ -160,19 +160,19 @@ Namespace Fsm12
             Do
                 Thread.Sleep(100)
                 If Not running Then Exit Do
-                Dim now As Splicer
+                Dim current As Splicer
                 Try
-                    now = Plugged()
+                    current = Plugged()
                 Catch ex As IOException
                     Continue Do
                 End Try
-                If now IsNot device Then
+                If current IsNot device Then
                     If device IsNot Nothing Then
                         device = Nothing
                         RaiseEvent Detached(Me, EventArgs.Empty)
                     End If
-                    If now IsNot Nothing Then
-                        device = now
+                    If current IsNot Nothing Then
+                        device = current
                         RaiseEvent Attached(Me, EventArgs.Empty)
                     End If
                 End If
@@ -181,13 +181,13 @@ Namespace Fsm12
 
         Private Function Plugged() As Splicer
             If Not File.Exists(plugFile) Then Return Nothing
-            Dim data As String = File.ReadAllText(plugFile).Trim()
-            If data = "" Then data = Environment.GetEnvironmentVariable("FSM12_SPLICER")
-            If String.IsNullOrEmpty(data) Then data = "splicer.txt"
-            data = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(UsbCoreClass).Assembly.Location), data))
-            If Not splicers.ContainsKey(data) Then splicers(data) = New Splicer(data)
-            If splicers(data).restartUntil > Date.Now Then Return Nothing
-            Return splicers(data)
+            Dim dataFile As String = File.ReadAllText(plugFile).Trim()
+            If dataFile = "" Then dataFile = Environment.GetEnvironmentVariable("FSM12_SPLICER")
+            If String.IsNullOrEmpty(dataFile) Then dataFile = "splicer.txt"
+            dataFile = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(UsbCoreClass).Assembly.Location), dataFile))
+            If Not splicers.ContainsKey(dataFile) Then splicers(dataFile) = New Splicer(dataFile)
+            If splicers(dataFile).restartUntil > Date.Now Then Return Nothing
+            Return splicers(dataFile)
         End Function
 
         ' Live frames: the fibers close in and part again, two views at a time.
