@@ -68,17 +68,17 @@ namespace DATACONNECTION
 		
 		public DataForMassSplicer()
 		{
-			Info = new string[4];
+			Info = new string[INFO_DATA_COUNT];
 			no_ = new FiberData[0];
 			count_ = 0;
 		}
 		
-		public void AddError(int count) {
+		public void AddError(int fiberIndex) {
 			// Indexes at or past the fiber count are ignored instead of throwing.
-			if (count >= count_) {
+			if (fiberIndex >= count_) {
 				return;
 			}
-			no_[count].AddErr();
+			no_[fiberIndex].AddErr();
 		}
 		
 		/// <summary>

@@ -41,7 +41,7 @@ namespace DATACONNECTION
             mCld.MaxSelectionCount = 1;
         }
 
-        public bool GetShowFlag()
+        public bool IsValueInRange()
         {
             Int32 current = DateTimeToInt(currentValue_);
             // Dates are compared as yyyyMMdd numbers, so the time of day is ignored.

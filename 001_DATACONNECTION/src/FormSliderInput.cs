@@ -43,18 +43,18 @@ namespace DATACONNECTION
             }
             catch
             {
-                // Not a number: out of range, so GetShowFlag keeps the dialog closed.
+                // Not a number: out of range, so IsValueInRange keeps the dialog closed.
                 currentValue_ = definition.min - 1;
                 return;
             }
-            if (GetShowFlag())
+            if (IsValueInRange())
             {
                 trbValue.Value = (currentValue_ - definition.min) / step_;
             }
             ShowValue();
         }
 
-        public bool GetShowFlag()
+        public bool IsValueInRange()
         {
             return (definition_.min <= currentValue_) && (currentValue_ <= definition_.max);
         }

@@ -1275,7 +1275,7 @@ namespace DATACONNECTION
             }
         }
 
-        public static string MESSAGE_MEMORY_NO
+        public static string LABEL_MEMORY_NO
         {
             get
             {

@@ -96,7 +96,7 @@ namespace DATACONNECTION
             get { return type_; }
         }
 
-        private Hashtable valueListTable
+        private Hashtable displayValueListTable
         {
             get
             {
@@ -317,33 +317,33 @@ namespace DATACONNECTION
             XmlElement element = document.CreateElement("Parameter");
 
             XmlElement childElement = document.CreateElement("Name");
-            XmlText textElement = document.CreateTextNode(name_);
-            childElement.AppendChild(textElement);
+            XmlText textNode = document.CreateTextNode(name_);
+            childElement.AppendChild(textNode);
             element.AppendChild(childElement);
 
             childElement = document.CreateElement("NameJp");
-            textElement = document.CreateTextNode(nameJp_);
-            childElement.AppendChild(textElement);
+            textNode = document.CreateTextNode(nameJp_);
+            childElement.AppendChild(textNode);
             element.AppendChild(childElement);
 
             childElement = document.CreateElement("Type");
-            textElement = document.CreateTextNode(ReplaceEnumToText(type));
-            childElement.AppendChild(textElement);
+            textNode = document.CreateTextNode(ReplaceEnumToText(type));
+            childElement.AppendChild(textNode);
             element.AppendChild(childElement);
 
             if (visibleModes_ != null)
             {
                 childElement = document.CreateElement("ModesForVisible");
-                textElement = document.CreateTextNode(CombineString(visibleModes_));
-                childElement.AppendChild(textElement);
+                textNode = document.CreateTextNode(CombineString(visibleModes_));
+                childElement.AppendChild(textNode);
                 element.AppendChild(childElement);
             }
 
             if (editableModes_ != null)
             {
                 childElement = document.CreateElement("ModesForEditable");
-                textElement = document.CreateTextNode(CombineString(editableModes_));
-                childElement.AppendChild(textElement);
+                textNode = document.CreateTextNode(CombineString(editableModes_));
+                childElement.AppendChild(textNode);
                 element.AppendChild(childElement);
             }
 
@@ -357,8 +357,8 @@ namespace DATACONNECTION
                 attribute = document.CreateAttribute("Mode");
                 attribute.Value = key;
                 childElement.Attributes.Append(attribute);
-                textElement = document.CreateTextNode((string)valueListTable_[key]);
-                childElement.AppendChild(textElement);
+                textNode = document.CreateTextNode((string)valueListTable_[key]);
+                childElement.AppendChild(textNode);
                 element.AppendChild(childElement);
             }
             keys = new String[valueListTableJp_.Count];
@@ -370,8 +370,8 @@ namespace DATACONNECTION
                 attribute = document.CreateAttribute("Mode");
                 attribute.Value = key;
                 childElement.Attributes.Append(attribute);
-                textElement = document.CreateTextNode((string)valueListTableJp_[key]);
-                childElement.AppendChild(textElement);
+                textNode = document.CreateTextNode((string)valueListTableJp_[key]);
+                childElement.AppendChild(textNode);
                 element.AppendChild(childElement);
             }
 
@@ -384,8 +384,8 @@ namespace DATACONNECTION
                 attribute = document.CreateAttribute("Mode");
                 attribute.Value = key;
                 childElement.Attributes.Append(attribute);
-                textElement = document.CreateTextNode((string)initialValueTable_[key]);
-                childElement.AppendChild(textElement);
+                textNode = document.CreateTextNode((string)initialValueTable_[key]);
+                childElement.AppendChild(textNode);
                 element.AppendChild(childElement);
             }
 
@@ -394,29 +394,29 @@ namespace DATACONNECTION
                 if (unit != null)
                 {
                     childElement = document.CreateElement("Unit");
-                    textElement = document.CreateTextNode(unit);
-                    childElement.AppendChild(textElement);
+                    textNode = document.CreateTextNode(unit);
+                    childElement.AppendChild(textNode);
                     element.AppendChild(childElement);
                 }
 
                 childElement = document.CreateElement("Minimum");
-                textElement = document.CreateTextNode(min.ToString());
-                childElement.AppendChild(textElement);
+                textNode = document.CreateTextNode(min.ToString());
+                childElement.AppendChild(textNode);
                 element.AppendChild(childElement);
 
                 childElement = document.CreateElement("Increment");
-                textElement = document.CreateTextNode(increment.ToString());
-                childElement.AppendChild(textElement);
+                textNode = document.CreateTextNode(increment.ToString());
+                childElement.AppendChild(textNode);
                 element.AppendChild(childElement);
 
                 childElement = document.CreateElement("Maximum");
-                textElement = document.CreateTextNode(max.ToString());
-                childElement.AppendChild(textElement);
+                textNode = document.CreateTextNode(max.ToString());
+                childElement.AppendChild(textNode);
                 element.AppendChild(childElement);
 
                 childElement = document.CreateElement("DecimalPoint");
-                textElement = document.CreateTextNode(decimalPoint.ToString());
-                childElement.AppendChild(textElement);
+                textNode = document.CreateTextNode(decimalPoint.ToString());
+                childElement.AppendChild(textNode);
                 element.AppendChild(childElement);
             }
 
@@ -430,20 +430,20 @@ namespace DATACONNECTION
         public ParameterDefinition(string definition)
         {
             // パイプライン(|)でパラメータを分割する
-            string[] param = definition.Split('|');
+            string[] fields = definition.Split('|');
 
             //ワードID
-            identifier_ = param[0].Trim().ToUpper();
+            identifier_ = fields[0].Trim().ToUpper();
             if (identifier == "SLEEVETYPE")
             {
                 CreateSleeveTable();
             }
             //ワード名
-            name_ = param[1].Trim();
+            name_ = fields[1].Trim();
             //ワード説明：日本語表示
-            nameJp_ = param[2].Trim();
+            nameJp_ = fields[2].Trim();
             //パラメータタイプ
-            type_ = ReplaceTextToEnum(param[3].Trim());
+            type_ = ReplaceTextToEnum(fields[3].Trim());
 
             //入力タイプキャプションは以下の入力がない
             if (type == EnParamType.TYPE_CAPTION)
@@ -453,27 +453,27 @@ namespace DATACONNECTION
             }
 
             //使用用途別リストの有無：8パターン
-            if (param.Length <= 4)
+            if (fields.Length <= 4)
             {
                 return;
             }
             // Once a fifth field exists, fields up to index 8 must all be present, and numeric
             // types need up to index 13, or indexing throws.
-            if (param[4].Trim() != "")
+            if (fields[4].Trim() != "")
             {
                 // Spaces around commas are removed, so "A , B" becomes ["A","B"].
-                visibleModes_ = System.Text.RegularExpressions.Regex.Replace(param[4].Trim(), "\\s*,\\s*", ",").Split(',');
+                visibleModes_ = System.Text.RegularExpressions.Regex.Replace(fields[4].Trim(), "\\s*,\\s*", ",").Split(',');
             }
-            if (param[5].Trim() != "")
+            if (fields[5].Trim() != "")
             {
-                editableModes_ = System.Text.RegularExpressions.Regex.Replace(param[5].Trim(), "\\s*,\\s*", ",").Split(',');
+                editableModes_ = System.Text.RegularExpressions.Regex.Replace(fields[5].Trim(), "\\s*,\\s*", ",").Split(',');
             }
             //ワードリスト初期値
-            valueListTable_ = CreateTable(param[6].Trim());
+            valueListTable_ = CreateTable(fields[6].Trim());
             //ワードリスト初期値（日本語）
-            valueListTableJp_ = CreateTable(param[7].Trim());
+            valueListTableJp_ = CreateTable(fields[7].Trim());
             //ワード初期値
-            initialValueTable_ = CreateTable(param[8].Trim());
+            initialValueTable_ = CreateTable(fields[8].Trim());
 
             if (!IsNumeral())
             {
@@ -481,18 +481,18 @@ namespace DATACONNECTION
                 return;
             }
             //単位
-            if (param[9].Trim() != "")
+            if (fields[9].Trim() != "")
             {
-                unit_ = param[9].Trim();
+                unit_ = fields[9].Trim();
             }
             //最小値
-            min_ = Int32.Parse(param[10]);
+            min_ = Int32.Parse(fields[10]);
             //増減値
-            increment_ = Int32.Parse(param[11]);
+            increment_ = Int32.Parse(fields[11]);
             //最大値
-            max_ = Int32.Parse(param[12]);
+            max_ = Int32.Parse(fields[12]);
             //小数点位置
-            decimalPoint_ = Int32.Parse(param[13]);
+            decimalPoint_ = Int32.Parse(fields[13]);
         }
 
         /// <summary>
@@ -504,16 +504,16 @@ namespace DATACONNECTION
         {
             Hashtable hashTable = new Hashtable();
 
-            foreach (string paramList in keyAndValue.Split(';'))
+            foreach (string entry in keyAndValue.Split(';'))
             {
 
                 //指定したmodeに":(分割文字)"が存在する場合
-                if (paramList.IndexOf(':') >= 0)
+                if (entry.IndexOf(':') >= 0)
                 {
                     //modeから":"の前後で分割
-                    string[] params2 = paramList.Split(':');
-                    string[] modes = params2[0].Split(',');
-                    string wordList = params2[1].Trim();
+                    string[] modesAndList = entry.Split(':');
+                    string[] modes = modesAndList[0].Split(',');
+                    string wordList = modesAndList[1].Trim();
                     //識別用
                     foreach (string mode in modes)
                     {
@@ -679,7 +679,6 @@ namespace DATACONNECTION
         /// <returns>編集できるかどうか</returns>
         public bool IsEditable(string mode)
         {
-            #region 変更要求事項No.92対応 親記録メディア情報編集対象モード追加
 
             if (editableModes_ == null)
             {
@@ -704,7 +703,6 @@ namespace DATACONNECTION
             // modesForEditable に現在の用途モードがあれば編集可能
             return ((Array.IndexOf(editableModes_, mode) >= 0));
 
-            #endregion 変更要求事項No.92対応 親記録メディア情報編集対象モード追加
         }
 
         /// <summary>
@@ -728,15 +726,15 @@ namespace DATACONNECTION
             string valueList;
             // A mode with no list of its own falls back to the MODE_DEFAULT list. If that is
             // missing too, the result is null.
-            if (mode == null || valueListTable[mode] == null)
+            if (mode == null || displayValueListTable[mode] == null)
             {
                 // 用途モード不明 or 指定した用途モードがリストに未登録なら、共通モードを使用
-                valueList = (string)valueListTable[MODE_DEFAULT];
+                valueList = (string)displayValueListTable[MODE_DEFAULT];
             }
             else
             {
                 // 指定した用途モードの値リストを返す
-                valueList = (string)valueListTable[mode];
+                valueList = (string)displayValueListTable[mode];
             }
 
             return DivideString(valueList);
@@ -787,7 +785,7 @@ namespace DATACONNECTION
                 return new string[] { };
             }
 
-            string valueList = (string)valueListTable[locale];
+            string valueList = (string)displayValueListTable[locale];
             if (valueList == null || valueList == "")
             {
                 // ロケールに対するリストが定義されていない
@@ -1275,8 +1273,8 @@ namespace DATACONNECTION
             // Scales the stored integer down by decimalPoint places and prints exactly that many
             // decimals, e.g. 1234 with decimalPoint 2 gives "12.34"; a negative decimalPoint would
             // make the format string invalid.
-            double param = value * Math.Pow(0.1, decimalPoint);
-            return param.ToString("F" + decimalPoint.ToString());
+            double scaled = value * Math.Pow(0.1, decimalPoint);
+            return scaled.ToString("F" + decimalPoint.ToString());
         }
 
         /// <summary>
@@ -1308,7 +1306,7 @@ namespace DATACONNECTION
             }
             // Throws when the mode has no list. Entries are "code=text". Any input without a match
             // makes the whole result null.
-            string[] valueArray = ((string)valueListTable[mode]).Split(',');
+            string[] valueArray = ((string)displayValueListTable[mode]).Split(',');
             try
             {
                 for (int i = 0; i < strArray.Length; i++)
@@ -1348,7 +1346,7 @@ namespace DATACONNECTION
 
             // The reverse of ReceiveDataToStr: it matches on the text after '=' and returns the
             // code. A missing mode list throws before the try.
-            string[] valueArray = ((string)valueListTable[mode]).Split(',');
+            string[] valueArray = ((string)displayValueListTable[mode]).Split(',');
             try
             {
                 for (int i = 0; i < strArray.Length; i++)

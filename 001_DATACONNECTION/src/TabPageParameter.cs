@@ -134,7 +134,6 @@ namespace DATACONNECTION
             DGridViewSettings.ShowEditingIcon = false;
             DGridViewSettings.Size = new Size(738, 232);
             DGridViewSettings.TabIndex = 4;
-            DGridViewSettings.BorderStyle = BorderStyle.Fixed3D;
 
             pnlMain.Controls.Add(DGridViewSettings);
             pnlMain.Location = new Point(12, 12);
@@ -148,7 +147,7 @@ namespace DATACONNECTION
             ResumeLayout(false);
         }
 
-        private string[] sleevetypes = new string[30];
+        private string[] sleevetypes = new string[FsmConst.MAX_HEAT_MODE_COUNT];
 
         public TabPageParameter(string title, string ID, object parent)
         {
@@ -168,10 +167,10 @@ namespace DATACONNECTION
                     SetIndexRange(false, 0, 0);
                     break;
                 case "SPL":
-                    SetIndexRange(true, 1, 100);
+                    SetIndexRange(true, 1, FsmConst.MAX_SPLICE_MODE_COUNT);
                     break;
                 case "HEAT":
-                    SetIndexRange(true, 1, 30);
+                    SetIndexRange(true, 1, FsmConst.MAX_HEAT_MODE_COUNT);
                     break;
                 case "UTY":
                     SetIndexRange(false, 0, 0);
@@ -342,7 +341,6 @@ namespace DATACONNECTION
             else
                 pnlButtons.EnableButtons(DataCompleted);
             pnlIndex.Enabled = !isTransferring;
-            pnlIndex.Enabled = !isTransferring;
         }
         #endregion
 
@@ -391,7 +389,7 @@ namespace DATACONNECTION
             if (!IsMemoryData)
                 enableParentButtons(enable);
         }
-        private bool preCheck(bool checkCount, bool isAll)
+        private bool PreCheckFails(bool checkCount, bool isAll)
         {
             if (!FsmUSBComm.isAttached)
             {
@@ -458,25 +456,25 @@ namespace DATACONNECTION
                 if (strbuf == null || strbuf == "")
                     return;
                 string[] vals = strbuf.Split('|');
-                string count = vals[1];
+                string countField = vals[1];
                 // The reply is expected as "...|COUNT=<n>..." with the count in the second '|'
                 // field; a reply in another shape throws here.
-                int c = int.Parse(count.Split('=')[1]);
+                int recordCount = int.Parse(countField.Split('=')[1]);
                 // A memory with no records finishes the download and shows a notice, with no
                 // transfer started.
-                if (c == 0)
+                if (recordCount == 0)
                 {
                     OnDownloadCompleated(true);
                     FsmText.ShowInformationMessage(FsmText.MESSAGE_MEMORY_NONE, "Data Connection");
                     return;
                 }
                 // The index range for memory is set to every record the splicer reports.
-                pnlIndex.SetRange(1, c);
+                pnlIndex.SetRange(1, recordCount);
             }
 
-            // preCheck returns true when the download must not start; isParent_ as isAll widens
+            // PreCheckFails returns true when the download must not start; isParent_ as isAll widens
             // the range to everything for a parent-driven run.
-            if (preCheck(false,isParent_))
+            if (PreCheckFails(false,isParent_))
             {
                 OnDownloadCompleated(true);
                 return;
@@ -484,7 +482,7 @@ namespace DATACONNECTION
 
             FsmUSBComm.StartTransfer();
             ClearGrid();
-            progressStart(0, 100, "[ " + this.Text + " ] " + FsmText.STATUS_RECEIVING);
+            progressStart(0, ConstantValue.PERCENT_100, "[ " + this.Text + " ] " + FsmText.STATUS_RECEIVING);
             enableInputItems(false);
             ClearGrid();
             
@@ -509,7 +507,7 @@ namespace DATACONNECTION
             if (!isParent_ && !FsmText.ShowQuestionMessage(FsmText.MESSAGE_OVERWRITE_SPLICER_SETTINGS, "Data Connection"))
                 return;
 
-            if (preCheck(true,false))
+            if (PreCheckFails(true,false))
             {
                 OnUploadCompleated(true);
                 return;
@@ -525,7 +523,7 @@ namespace DATACONNECTION
             }
 
             FsmUSBComm.StartTransfer();
-            progressStart(0, 100, "[ " + this.Text + " ] " + FsmText.STATUS_SENDING);
+            progressStart(0, ConstantValue.PERCENT_100, "[ " + this.Text + " ] " + FsmText.STATUS_SENDING);
             enableInputItems(false);
 
             BackgroundWorkerUpload.RunWorkerAsync();
@@ -546,7 +544,7 @@ namespace DATACONNECTION
 
             FsmUSBComm.StartTransfer();
             enableInputItems(false);
-            progressStart(0, 100, "[ " + this.Text + " ] " + FsmText.STATUS_SAVING);
+            progressStart(0, ConstantValue.PERCENT_100, "[ " + this.Text + " ] " + FsmText.STATUS_SAVING);
             BackgroundWorkerSave.RunWorkerAsync();
         }
         public void btnLoad_Click(object sender, EventArgs e)
@@ -567,7 +565,7 @@ namespace DATACONNECTION
             FsmUSBComm.StartTransfer();
             enableInputItems(false);
             ClearGrid();
-            progressStart(0, 100, "[ " + this.Text + " ] " + FsmText.STATUS_LOADING);
+            progressStart(0, ConstantValue.PERCENT_100, "[ " + this.Text + " ] " + FsmText.STATUS_LOADING);
             BackgroundWorkerLoad.RunWorkerAsync();
         }
         public void btnExcel_Click(object sender, EventArgs e)
@@ -582,8 +580,8 @@ namespace DATACONNECTION
 
             // One Excel file per EXCEL_MAX columns: e.g. 300 columns give 300 / 255 + 1 = 2 files,
             // the second named with "_2" before the 4-character extension.
-            int num = DGridViewSettings.ColumnCount / EXCEL_MAX + 1;
-            for (int i=0; i<num; i++)
+            int fileCount = DGridViewSettings.ColumnCount / EXCEL_MAX + 1;
+            for (int i=0; i<fileCount; i++)
             {
                 tmpName = saveloadFileName;
                 if (i != 0)
@@ -600,7 +598,7 @@ namespace DATACONNECTION
             }
             FsmUSBComm.StartTransfer();
             enableInputItems(false);
-            progressStart(0, 100, "[ " + this.Text + " ] " + FsmText.STATUS_SAVING);
+            progressStart(0, ConstantValue.PERCENT_100, "[ " + this.Text + " ] " + FsmText.STATUS_SAVING);
 
             BackgroundWorkerExcel.RunWorkerAsync();
         }
@@ -840,7 +838,7 @@ namespace DATACONNECTION
             {
                 FormDateInput frm = new FormDateInput(definition.min, definition.max,
                     (string)DGridViewSettings[c, r].Value);
-                if (frm.GetShowFlag() && frm.ShowDialog() == DialogResult.OK)
+                if (frm.IsValueInRange() && frm.ShowDialog() == DialogResult.OK)
                 {
                     DGridViewSettings[c, r].Value = frm.resultValue;
                     DGridViewSettings.EndEdit();
@@ -849,7 +847,7 @@ namespace DATACONNECTION
             else if (definition.IsNumeral())
             {
                 FormSliderInput frm = new FormSliderInput(definition, selectedMode, (string)DGridViewSettings[c, r].Value);
-                if (frm.GetShowFlag() && frm.ShowDialog() == DialogResult.OK)
+                if (frm.IsValueInRange() && frm.ShowDialog() == DialogResult.OK)
                 {
                     DGridViewSettings[c, r].Value = frm.resultValue;
                     DGridViewSettings.EndEdit();
@@ -981,11 +979,11 @@ namespace DATACONNECTION
                 }
 
                 {
-                    string strbuf = "";
-                    strbuf = FsmUSBComm.SendTextAndReceiveText(sendStr, 5000);
+                    string reply = "";
+                    reply = FsmUSBComm.SendTextAndReceiveText(sendStr, 5000);
                     // An empty or missing reply ends the worker with Result true, which the
                     // completion handler shows as "splicer not ready".
-                    if (strbuf == null || strbuf == "")
+                    if (reply == null || reply == "")
                     {
                         e.Result = true;
                         return;
@@ -994,23 +992,23 @@ namespace DATACONNECTION
                     // BLANK.
                     if (identifier == "SPL" && modelName_ == "12R")
                     {
-                        if (strbuf.IndexOf("FIBERTYPE=BLANK") < 0)
+                        if (reply.IndexOf("FIBERTYPE=BLANK") < 0)
                         {
                             // Match.Index is 0 both for no match and for a match at the very
                             // start; the pattern begins with '|', so a real match is never at
                             // index 0.
-                            if(Regex.Match(strbuf, @"\|FIBERCOUNT=[\d]{1,2}\|").Index > 0)
-                                strbuf = AddFiberCount(strbuf);
+                            if(Regex.Match(reply, @"\|FIBERCOUNT=[\d]{1,2}\|").Index > 0)
+                                reply = AddFiberCount(reply);
                         }
                     }
 
-                    tmpDataStrings_[i - pnlIndex.StartNumber] = strbuf;
+                    tmpDataStrings_[i - pnlIndex.StartNumber] = reply;
                     // Progress e.g. range 1..100, index 25: 100 * 25 / 100 = 25 percent.
                     BackgroundWorkerDownload.ReportProgress(100 * (i - pnlIndex.StartNumber + 1) / pnlIndex.Count);
                 }
             }
 
-            BackgroundWorkerDownload.ReportProgress(100);
+            BackgroundWorkerDownload.ReportProgress(ConstantValue.PERCENT_100);
             // completed is not reset at the start of the download, so a value left by an earlier
             // operation still counts; only the Result flag marks a failed read here.
             completed = true;
@@ -1039,7 +1037,7 @@ namespace DATACONNECTION
             if (e.Result != null && e.Result.GetType() == typeof(bool) && (bool)e.Result)
             {
                 FsmText.ShowErrorMessage(FsmText.ERROR_SPLICER_NOT_READY, "Data Connection");
-                progressStart(0, 100, "");
+                progressStart(0, ConstantValue.PERCENT_100, "");
                 FsmUSBComm.EndTransfer();
                 enableInputItems(true);
                 OnDownloadCompleated(true);
@@ -1089,18 +1087,18 @@ namespace DATACONNECTION
                 }
                 catch { }
             }
-            for (int columnindex = pnlIndex.StartNumber; columnindex <= pnlIndex.EndNumber; columnindex++)
+            for (int modeNumber = pnlIndex.StartNumber; modeNumber <= pnlIndex.EndNumber; modeNumber++)
             {
                 string fibermode = null;
                 // The mode cell of the column decides how each value is converted to a command and
                 // which rows count as visible.
                 if (rowOfModeSelect_ >= 0)
-                    fibermode = (string)DGridViewSettings[columnindex - startColumnNumber, rowOfModeSelect_].Value;
+                    fibermode = (string)DGridViewSettings[modeNumber - startColumnNumber, rowOfModeSelect_].Value;
 
                 string sendStr = "";
                 for (int row = 0; row < DGridViewSettings.RowCount; row++)
                 {
-                    DataGridViewCell cell = DGridViewSettings[columnindex - startColumnNumber, row];
+                    DataGridViewCell cell = DGridViewSettings[modeNumber - startColumnNumber, row];
                     ParameterDefinition definition = parameterCollection[row].definition;
                     if (definition.type != ParameterDefinition.EnParamType.TYPE_CAPTION)
                     {
@@ -1141,7 +1139,7 @@ namespace DATACONNECTION
                                 // array holds the raw code; that array is indexed by grid column,
                                 // like the cell.
                                 if (definition.identifier == ID_SLEEVETYPE)
-                                    sendStr += "|" + definition.identifier + "=" + sleevetypes[columnindex - startColumnNumber];
+                                    sendStr += "|" + definition.identifier + "=" + sleevetypes[modeNumber - startColumnNumber];
                                 else
                                     sendStr += "|" + definition.identifier + "=" + definition.ReplaceTextToCommand((string)cell.Value, fibermode);
                             }
@@ -1149,26 +1147,26 @@ namespace DATACONNECTION
                         }
                     }
                 }
-                string strbuf = "";
-                string fixstr;
+                string reply = "";
+                string command;
                 if (identifier == "UTY")
-                    fixstr = parameterCollection.setCommand + sendStr;
+                    command = parameterCollection.setCommand + sendStr;
                 else
-                    fixstr = parameterCollection.setCommand + "-" + columnindex.ToString() + sendStr;
+                    command = parameterCollection.setCommand + "-" + modeNumber.ToString() + sendStr;
 
-                strbuf = FsmUSBComm.SendTextAndReceiveText(fixstr, 5000);
+                reply = FsmUSBComm.SendTextAndReceiveText(command, 5000);
                 // Any reply other than ACK stops the upload; completed stays false, so the
                 // completion handler reports failure to the parent.
-                if (strbuf == null || strbuf != FsmUSBComm.ResponseCodes.ACK)
+                if (reply == null || reply != FsmUSBComm.ResponseCodes.ACK)
                 {
                     FsmText.ShowErrorMessage(FsmText.ERROR_SPLICER_NOT_READY, "Data Connection");
                     return;
                 }
 
-                BackgroundWorkerUpload.ReportProgress(100 * (columnindex - pnlIndex.StartNumber + 1) / pnlIndex.Count);
+                BackgroundWorkerUpload.ReportProgress(100 * (modeNumber - pnlIndex.StartNumber + 1) / pnlIndex.Count);
             }
 
-            BackgroundWorkerUpload.ReportProgress(100);
+            BackgroundWorkerUpload.ReportProgress(ConstantValue.PERCENT_100);
             completed = true;
         }
         private void BackgroundWorkerUpload_RunWorkerCompleted(object sender, RunWorkerCompletedEventArgs e)
@@ -1197,7 +1195,7 @@ namespace DATACONNECTION
             // overwritten with the whole save string.
             tmpDataStrings_[0] = ConvertValuesToString();
 
-            BackgroundWorkerSave.ReportProgress(100);
+            BackgroundWorkerSave.ReportProgress(ConstantValue.PERCENT_100);
             completed = true;
 
         }
@@ -1267,7 +1265,7 @@ namespace DATACONNECTION
                 return;
             }
 
-            BackgroundWorkerLoad.ReportProgress(100);
+            BackgroundWorkerLoad.ReportProgress(ConstantValue.PERCENT_100);
             completed = true;
         }
         private void BackgroundWorkerLoad_RunWorkerCompleted(object sender, RunWorkerCompletedEventArgs e)
@@ -1366,7 +1364,7 @@ namespace DATACONNECTION
                 glid.SaveExcel(name);
             }
 
-            BackgroundWorkerExcel.ReportProgress(100);
+            BackgroundWorkerExcel.ReportProgress(ConstantValue.PERCENT_100);
             completed = true;
         }
         private void BackgroundWorkerExcel_RunWorkerCompleted(object sender, RunWorkerCompletedEventArgs e)
@@ -1438,7 +1436,7 @@ namespace DATACONNECTION
                 }
                 glid.SaveExcel(name, sheetName);
             }
-            BackgroundWorkerExcel.ReportProgress(100);
+            BackgroundWorkerExcel.ReportProgress(ConstantValue.PERCENT_100);
             completed = true;
         }
         #endregion
@@ -1475,29 +1473,29 @@ namespace DATACONNECTION
 
             str += "\0Value";
 
-            int number = 1;
+            int firstColumnNumber = 1;
             if (identifier == "SPL" || identifier == "HEAT")
             {
                 try
                 {
                     // Same header offset as in the upload: "No.<n>" of column 0 maps a splice
                     // number to a grid column. It stays 1 when the tab has no numbered columns.
-                    number = int.Parse(((string)DGridViewSettings.Columns[0].HeaderCell.Value).Replace(NUMBERING, ""));
+                    firstColumnNumber = int.Parse(((string)DGridViewSettings.Columns[0].HeaderCell.Value).Replace(NUMBERING, ""));
                 }
                 catch { }
             }
-            for (int column = pnlIndex.StartNumber; column <= pnlIndex.EndNumber; column++)
+            for (int modeNumber = pnlIndex.StartNumber; modeNumber <= pnlIndex.EndNumber; modeNumber++)
             {
                 string fibermode = null;
                 // Without an index range there is a single column and no mode row to read.
                 if (pnlIndex.IsEnable && rowOfModeSelect_ >= 0)
                 {
-                    fibermode = (string)DGridViewSettings[column - number, rowOfModeSelect_].Value;
+                    fibermode = (string)DGridViewSettings[modeNumber - firstColumnNumber, rowOfModeSelect_].Value;
                 }
                 string header = "Value";
                 if (pnlIndex.IsEnable)
                 {
-                    header = DGridViewSettings.Columns[column - number].HeaderText.Replace(NUMBERING, "");
+                    header = DGridViewSettings.Columns[modeNumber - firstColumnNumber].HeaderText.Replace(NUMBERING, "");
                 }
                 str += header + "\0=";
                 string values = "";
@@ -1518,18 +1516,18 @@ namespace DATACONNECTION
                         }
                         if (definition.identifier == ID_SLEEVETYPE)
                         {
-                            values += "|" + definition.identifier + "=" + sleevetypes[column - number];
+                            values += "|" + definition.identifier + "=" + sleevetypes[modeNumber - firstColumnNumber];
                         }
                         else
                         {
-                            values += "|" + definition.identifier + "=" + definition.ReplaceTextToCommand((string)DGridViewSettings[column - number, row].Value, fibermode);
+                            values += "|" + definition.identifier + "=" + definition.ReplaceTextToCommand((string)DGridViewSettings[modeNumber - firstColumnNumber, row].Value, fibermode);
                         }
                     }
                 }
                 str += values;
                 // Columns are joined with "\0|" and there is no separator after the last one;
                 // SetStringSetting splits on the same marker.
-                if (column == pnlIndex.EndNumber)
+                if (modeNumber == pnlIndex.EndNumber)
                     break;
                 str += "\0|";
             }
@@ -1714,14 +1712,14 @@ namespace DATACONNECTION
                 {
                     DataGridViewColumn column = DGridViewSettings.Columns[i - pnlIndex.StartNumber];
                     column.HeaderText = NUMBERING + i.ToString();
-                    column.Width = 136;
+                    column.Width = DCVisual.GridCell.CELL_WIDTH;
                     column.SortMode = DataGridViewColumnSortMode.NotSortable;
                 }
             }
             else
             {
                 DataGridViewColumn column = DGridViewSettings.Columns[0];
-                column.Width = 136;
+                column.Width = DCVisual.GridCell.CELL_WIDTH;
                 column.SortMode = DataGridViewColumnSortMode.NotSortable;
             }
 
@@ -1732,7 +1730,7 @@ namespace DATACONNECTION
             {
                 ParameterDefinition definition = parameterCollection[index].definition;
                 DataGridViewRow row = DGridViewSettings.Rows[index];
-                row.Height = 20;
+                row.Height = DCVisual.GridCell.CELL_HEIGHT;
                 if (definition.type == ParameterDefinition.EnParamType.TYPE_CAPTION)
                 {
                     row.HeaderCell.Value = definition.name;
@@ -1757,18 +1755,18 @@ namespace DATACONNECTION
             // Mono leaves the header width to be sized on request.
             DGridViewSettings.AutoResizeRowHeadersWidth(DGridViewSettings.RowHeadersWidthSizeMode);
 
-            for (int cl = 0; cl < pnlIndex.Count; cl++)
+            for (int column = 0; column < pnlIndex.Count; column++)
             {
                 // The shared collection is filled with one column's values at a time, so it always
                 // holds the last column after this loop.
-                parameterCollection.SetValues(tmpDataStrings_[cl]);
+                parameterCollection.SetValues(tmpDataStrings_[column]);
 
                 selectedMode = parameterCollection.GetModeName(rowOfModeSelect_);
 
                 for (int row = 0; row < parameterCollection.Count; row++)
                 {
                     ParameterDefinition definition = parameterCollection[row].definition;
-                    DataGridViewCell cell = DGridViewSettings[cl, row];
+                    DataGridViewCell cell = DGridViewSettings[column, row];
 
                     if (definition.type == ParameterDefinition.EnParamType.TYPE_CAPTION)
                     {
@@ -1784,7 +1782,7 @@ namespace DATACONNECTION
                         {
                             // The raw sleeve code is kept separately because the cell shows
                             // converted text, and upload and save send the raw code.
-                            sleevetypes[cl] = parameterCollection[row].value;
+                            sleevetypes[column] = parameterCollection[row].value;
                         }
 
                         bool visible = definition.IsVisible(selectedMode);
@@ -1804,7 +1802,7 @@ namespace DATACONNECTION
                                 DataGridViewComboBoxCell comboboxcell = CreateComboBox(definition,cell, replaced);
                                 // The first column cannot be BLANK, so that choice is removed from
                                 // its mode list.
-                                if (DGridViewSettings.Columns[cl].HeaderCell.Value != null && (string)DGridViewSettings.Columns[cl].HeaderCell.Value == "No.1")
+                                if (DGridViewSettings.Columns[column].HeaderCell.Value != null && (string)DGridViewSettings.Columns[column].HeaderCell.Value == "No.1")
                                 {
                                     if (definition.identifier == ID_FIBERTYPE || definition.identifier == ID_SLEEVETYPE)
                                         comboboxcell.Items.Remove("BLANK");
@@ -1831,12 +1829,12 @@ namespace DATACONNECTION
                                         }
                                     }
                                 }
-                                ReplaceCell(cl, row, comboboxcell);
+                                ReplaceCell(column, row, comboboxcell);
                             }
                         }
                     }
                 }
-                this.Invoke(progressUpdate, (int)(100.0 * cl / pnlIndex.Count));
+                this.Invoke(progressUpdate, (int)(100.0 * column / pnlIndex.Count));
             }
         }
 
@@ -1899,7 +1897,7 @@ namespace DATACONNECTION
             DGridViewSettings.ColumnCount = parameterCollection.Count + errorCount - 1;
             DGridViewSettings.RowCount = pnlIndex.Count;
 
-            DGridViewSettings.TopLeftHeaderCell.Value = FsmText.MESSAGE_MEMORY_NO;
+            DGridViewSettings.TopLeftHeaderCell.Value = FsmText.LABEL_MEMORY_NO;
             DGridViewSettings.TopLeftHeaderCell.Style.Font = DCVisual.GridCell.FONT_TITLE_CELL_FOR_MEM;
             DGridViewSettings.TopLeftHeaderCell.Style.Alignment = DataGridViewContentAlignment.MiddleCenter;
             DGridViewSettings.DefaultCellStyle.Font = DCVisual.GridCell.FONT_CELL;
@@ -1915,7 +1913,7 @@ namespace DATACONNECTION
                 {
                     DataGridViewRow row = DGridViewSettings.Rows[i-pnlIndex.StartNumber];
                     row.HeaderCell.Value = NUMBERING + i.ToString();
-                    row.Height = 20;
+                    row.Height = DCVisual.GridCell.CELL_HEIGHT;
                 }
             }
 
@@ -1944,9 +1942,8 @@ namespace DATACONNECTION
                     FsmText.ShowErrorMessage(FsmText.ERROR_SPLICER_NOT_READY, "Data Connection");
                     return;
                 }
-                column.HeaderText = t; ;
-                column.Width = w;
                 column.HeaderText = t;
+                column.Width = w;
                 column.SortMode = DataGridViewColumnSortMode.NotSortable;
                 if (definition.identifier == "ERR")
                 {
@@ -1960,9 +1957,9 @@ namespace DATACONNECTION
                 }
             }
 
-            for (int cl = 0; cl < pnlIndex.Count; cl++)
+            for (int recordRow = 0; recordRow < pnlIndex.Count; recordRow++)
             {
-                SetParamToValue(tmpDataStrings_[cl], ref copyItems);
+                SetParamToValue(tmpDataStrings_[recordRow], ref copyItems);
                 for (int item = 0; item < copyItems.Length; item++)
                 {
                     ParameterDefinition definition = copyItems[item].definition;
@@ -1979,25 +1976,25 @@ namespace DATACONNECTION
                             // their error columns hidden.
                             if (err >= errs.Length)
                             {
-                                DataGridViewCell cell = DGridViewSettings[item + err, cl];
+                                DataGridViewCell cell = DGridViewSettings[item + err, recordRow];
                                 SetCell(cell, false, false, false);
-                                cell.Style.BackColor = ((cl % 2) == 0) ? DCVisual.GridCell.COLOR_BACK_MEM_EVEN : DCVisual.GridCell.COLOR_BACK_MEM_ODD;
+                                cell.Style.BackColor = ((recordRow % 2) == 0) ? DCVisual.GridCell.COLOR_BACK_MEM_EVEN : DCVisual.GridCell.COLOR_BACK_MEM_ODD;
                             }
                             else
                             {
-                                DataGridViewCell cell = DGridViewSettings[item + err, cl];
+                                DataGridViewCell cell = DGridViewSettings[item + err, recordRow];
                                 bool visible = definition.IsVisible(selectedMode);
                                 bool editable = definition.IsEditable(selectedMode);
                                 SetCell(cell, visible, editable, definition.IsNumeral(), errs[err]);
                                 cell.Style.ForeColor = DCVisual.GridCell.COLOR_FORE_ENABLE;
-                                cell.Style.BackColor = ((cl % 2) == 0) ? DCVisual.GridCell.COLOR_BACK_MEM_EVEN : DCVisual.GridCell.COLOR_BACK_MEM_ODD;
+                                cell.Style.BackColor = ((recordRow % 2) == 0) ? DCVisual.GridCell.COLOR_BACK_MEM_EVEN : DCVisual.GridCell.COLOR_BACK_MEM_ODD;
                             }
                         }
-                        SetErrorForeColor(errs, DGridViewSettings.Rows[cl], copyItems);
+                        SetErrorForeColor(errs, DGridViewSettings.Rows[recordRow], copyItems);
                     }
                     else
                     {
-                        DataGridViewCell cell = DGridViewSettings[item, cl];
+                        DataGridViewCell cell = DGridViewSettings[item, recordRow];
 
                         string value = "";
                         if (copyItems[item].value != null)
@@ -2009,10 +2006,10 @@ namespace DATACONNECTION
                         bool editable = definition.IsEditable(selectedMode);
                         SetCell(cell, visible, editable, definition.IsNumeral(), value);
                         cell.Style.ForeColor = DCVisual.GridCell.COLOR_FORE_ENABLE;
-                        cell.Style.BackColor = ((cl % 2) == 0) ? DCVisual.GridCell.COLOR_BACK_MEM_EVEN : DCVisual.GridCell.COLOR_BACK_MEM_ODD;
+                        cell.Style.BackColor = ((recordRow % 2) == 0) ? DCVisual.GridCell.COLOR_BACK_MEM_EVEN : DCVisual.GridCell.COLOR_BACK_MEM_ODD;
                     }
                 }
-                this.Invoke(progressUpdate, (int)(100.0 * cl / pnlIndex.Count));
+                this.Invoke(progressUpdate, (int)(100.0 * recordRow / pnlIndex.Count));
             }
         }
 
@@ -2046,14 +2043,14 @@ namespace DATACONNECTION
             // number column, six per-fiber items and the error column.
             ParameterItem[] fixParam = new ParameterItem[12];
             DataForMassSplicer[] data = new DataForMassSplicer[pnlIndex.Count];
-            for (int i = 0; i < 4; i++)
+            for (int i = 0; i < DataForMassSplicer.INFO_DATA_COUNT; i++)
             {
                 fixParam[i] = parameterCollection[i].Clone();
             }
-            fixParam[4] = new ParameterItem(new ParameterDefinition("FIBERNO|Fiber No.,100|心線番号,100|STR"));
-            for (int i = 1; i < 7; i++)
+            fixParam[DataForMassSplicer.INFO_DATA_COUNT] = new ParameterItem(new ParameterDefinition("FIBERNO|Fiber No.,100|心線番号,100|STR"));
+            for (int i = 1; i < DataForMassSplicer.FIBER_DATA_COUNT; i++)
             {
-                fixParam[4 + i] = parameterCollection[3+i].Clone();
+                fixParam[DataForMassSplicer.INFO_DATA_COUNT + i] = parameterCollection[3+i].Clone();
             }
             fixParam[11] = parameterCollection[10].Clone();
 
@@ -2063,12 +2060,12 @@ namespace DATACONNECTION
             }
 
             int maxErr = -1;
-            for (int mb = 0; mb < data.Length; mb++)
+            for (int record = 0; record < data.Length; record++)
             {
-                for (int no = 0; no < data[mb].No.Length; no++)
+                for (int fiber = 0; fiber < data[record].No.Length; fiber++)
                 {
-                    if (maxErr < data[mb].No[no].Err.Length)
-                        maxErr = data[mb].No[no].Err.Length;
+                    if (maxErr < data[record].No[fiber].Err.Length)
+                        maxErr = data[record].No[fiber].Err.Length;
                 }
             }
             // Eleven fixed columns followed by as many error columns as the longest error list of
@@ -2082,7 +2079,7 @@ namespace DATACONNECTION
             }
             DGridViewSettings.RowCount = rowcount;
 
-            DGridViewSettings.TopLeftHeaderCell.Value = FsmText.MESSAGE_MEMORY_NO;
+            DGridViewSettings.TopLeftHeaderCell.Value = FsmText.LABEL_MEMORY_NO;
             DGridViewSettings.TopLeftHeaderCell.Style.Font = DCVisual.GridCell.FONT_TITLE_CELL_FOR_MEM;
             DGridViewSettings.TopLeftHeaderCell.Style.Alignment = DataGridViewContentAlignment.MiddleCenter;
 
@@ -2099,7 +2096,7 @@ namespace DATACONNECTION
                     DataGridViewRow row = DGridViewSettings.Rows[i - pnlIndex.StartNumber + rowbase];
                     rowbase += data[i - pnlIndex.StartNumber].No.Length - 1;
                     row.HeaderCell.Value = NUMBERING + i.ToString();
-                    row.Height = 20;
+                    row.Height = DCVisual.GridCell.CELL_HEIGHT;
                 }
             }
 
@@ -2127,79 +2124,79 @@ namespace DATACONNECTION
             }
 
             rowbase = 0;
-            for (int pagebase = 0; pagebase < data.Length; pagebase++)
+            for (int recordIndex = 0; recordIndex < data.Length; recordIndex++)
             {
-                for (int i = 0; i < data[pagebase].No.Length; i++)
+                for (int i = 0; i < data[recordIndex].No.Length; i++)
                 {
                     // Record-level values are shown on the first fiber row only; the other rows of
                     // that record leave those cells hidden.
                     if (i == 0)
                     {
-                        for (int j = 0; j < 4; j++)
+                        for (int j = 0; j < DataForMassSplicer.INFO_DATA_COUNT; j++)
                         {
                             ParameterDefinition defi = fixParam[j].definition;
                             DataGridViewCell cel = DGridViewSettings[j, rowbase + i];
-                            string valu = data[pagebase].Info[j];
+                            string valu = data[recordIndex].Info[j];
                             if (defi.unit != null && defi.unit != "")
                                 valu += " " + defi.unit;
                             SetCell(cel, true, false, false, valu);
                             cel.Style.ForeColor = DCVisual.GridCell.COLOR_FORE_ENABLE;
-                            cel.Style.BackColor = ((pagebase % 2) == 0) ? DCVisual.GridCell.COLOR_BACK_MEM_EVEN : DCVisual.GridCell.COLOR_BACK_MEM_ODD;
+                            cel.Style.BackColor = ((recordIndex % 2) == 0) ? DCVisual.GridCell.COLOR_BACK_MEM_EVEN : DCVisual.GridCell.COLOR_BACK_MEM_ODD;
                         }
                     }
                     else
                     {
-                        for (int j = 0; j < 4; j++)
+                        for (int j = 0; j < DataForMassSplicer.INFO_DATA_COUNT; j++)
                         {
                             DataGridViewCell cel = DGridViewSettings[j, rowbase + i];
                             SetCell(cel, false, false, false);
-                            cel.Style.BackColor = ((pagebase % 2) == 0) ? DCVisual.GridCell.COLOR_BACK_MEM_EVEN : DCVisual.GridCell.COLOR_BACK_MEM_ODD;
+                            cel.Style.BackColor = ((recordIndex % 2) == 0) ? DCVisual.GridCell.COLOR_BACK_MEM_EVEN : DCVisual.GridCell.COLOR_BACK_MEM_ODD;
                         }
                     }
                 }
 
-                for (int i = 0; i < data[pagebase].No.Length; i++)
+                for (int i = 0; i < data[recordIndex].No.Length; i++)
                 {
-                    for (int j = 0; j < 7; j++)
+                    for (int j = 0; j < DataForMassSplicer.FIBER_DATA_COUNT; j++)
                     {
-                        ParameterDefinition defi = fixParam[4 + j].definition;
-                        DataGridViewCell cel = DGridViewSettings[4 + j, rowbase + i];
-                        string valu = data[pagebase].No[i].Data[j];
+                        ParameterDefinition defi = fixParam[DataForMassSplicer.INFO_DATA_COUNT + j].definition;
+                        DataGridViewCell cel = DGridViewSettings[DataForMassSplicer.INFO_DATA_COUNT + j, rowbase + i];
+                        string valu = data[recordIndex].No[i].Data[j];
                         if (defi.unit != null && defi.unit != "")
                             valu += " " + defi.unit;
                         SetCell(cel, true, false, false, valu);
                         cel.Style.ForeColor = DCVisual.GridCell.COLOR_FORE_ENABLE;
-                        cel.Style.BackColor = ((pagebase % 2) == 0) ? DCVisual.GridCell.COLOR_BACK_MEM_EVEN : DCVisual.GridCell.COLOR_BACK_MEM_ODD;
+                        cel.Style.BackColor = ((recordIndex % 2) == 0) ? DCVisual.GridCell.COLOR_BACK_MEM_EVEN : DCVisual.GridCell.COLOR_BACK_MEM_ODD;
                     }
                 }
-                for (int i = 0; i < data[pagebase].No.Length; i++)
+                for (int i = 0; i < data[recordIndex].No.Length; i++)
                 {
                     for (int j = 11; j < DGridViewSettings.ColumnCount; j++)
                     {
-                        if (j - 11 < data[pagebase].No[i].Err.Length )
+                        if (j - 11 < data[recordIndex].No[i].Err.Length )
                         {
                             ParameterDefinition defi = fixParam[11].definition;
                             DataGridViewCell cel = DGridViewSettings[j, rowbase + i];
-                            string valu = data[pagebase].No[i].Err[j - 11];
+                            string valu = data[recordIndex].No[i].Err[j - 11];
                             if (defi.unit != null && defi.unit != "")
                                 valu += " " + defi.unit;
                             SetCell(cel, true, false, false, valu);
                             cel.Style.ForeColor = DCVisual.GridCell.COLOR_FORE_ENABLE;
-                            cel.Style.BackColor = ((pagebase % 2) == 0) ? DCVisual.GridCell.COLOR_BACK_MEM_EVEN : DCVisual.GridCell.COLOR_BACK_MEM_ODD;
+                            cel.Style.BackColor = ((recordIndex % 2) == 0) ? DCVisual.GridCell.COLOR_BACK_MEM_EVEN : DCVisual.GridCell.COLOR_BACK_MEM_ODD;
                         }
                         else
                         {
                             DataGridViewCell cel = DGridViewSettings[j, rowbase + i];
                             SetCell(cel, false, false, false);
-                            cel.Style.BackColor = ((pagebase % 2) == 0) ? DCVisual.GridCell.COLOR_BACK_MEM_EVEN : DCVisual.GridCell.COLOR_BACK_MEM_ODD;
+                            cel.Style.BackColor = ((recordIndex % 2) == 0) ? DCVisual.GridCell.COLOR_BACK_MEM_EVEN : DCVisual.GridCell.COLOR_BACK_MEM_ODD;
                         }
                     }
 
-                    SetErrorForeColor(data[pagebase].No[i].Err, DGridViewSettings.Rows[rowbase+i], fixParam);
+                    SetErrorForeColor(data[recordIndex].No[i].Err, DGridViewSettings.Rows[rowbase+i], fixParam);
                 }
 
-                rowbase += data[pagebase].No.Length;
-                this.Invoke(progressUpdate, (int)(100.0 * pagebase / pnlIndex.Count));
+                rowbase += data[recordIndex].No.Length;
+                this.Invoke(progressUpdate, (int)(100.0 * recordIndex / pnlIndex.Count));
             }
         }
         #endregion
@@ -2207,7 +2204,7 @@ namespace DATACONNECTION
         #region error convert
         private int GetErrorCount(string[] strArray)
         {
-            int ret = 0;
+            int maxErrorCount = 0;
             for (int item = 0; item < strArray.Length; item++)
             {
                 string str = strArray[item];
@@ -2223,21 +2220,21 @@ namespace DATACONNECTION
                     {
                         // Error codes within one record are separated by '-', so "E1-E2-E3" counts
                         // as 3.
-                        int num = v.Split('-').Length;
-                        if (ret < num)
-                            ret = num;
+                        int errorCount = v.Split('-').Length;
+                        if (maxErrorCount < errorCount)
+                            maxErrorCount = errorCount;
                     }
                 }
             }
-            return ret;
+            return maxErrorCount;
         }
         private void SetErrorForeColor(string[] errArray, DataGridViewRow row, ParameterItem[] param)
         {
-            string temp = null;
+            string joinedErrors = null;
 
             for (int err = 0; err < errArray.Length; err++)
             {
-                temp += errArray[err]+",";
+                joinedErrors += errArray[err]+",";
             }
             ParameterItem errItem = null;
             for (int i = 0; i < param.Length; i++)
@@ -2252,7 +2249,7 @@ namespace DATACONNECTION
                 return;
             // The error list is rebuilt from the displayed texts and turned back into codes to
             // match against the third part of each column name.
-            errItem.value = temp.Substring(0, temp.Length - 1);
+            errItem.value = joinedErrors.Substring(0, joinedErrors.Length - 1);
 
             errArray = InverseErr(errItem).Split('-');
             for (int err = 0; err < errArray.Length; err++)
@@ -2313,7 +2310,7 @@ namespace DATACONNECTION
                 string[] dataArray = v.Split(',');
                 bool isOk = false;
 
-                for (int i = 0; i < 4; i++)
+                for (int i = 0; i < DataForMassSplicer.INFO_DATA_COUNT; i++)
                 {
                     if (param[i].definition.identifier == p.ToUpper())
                     {
@@ -2325,9 +2322,9 @@ namespace DATACONNECTION
                 if (isOk)
                     continue;
 
-                for (int i = 1; i < 7; i++)
+                for (int i = 1; i < DataForMassSplicer.FIBER_DATA_COUNT; i++)
                 {
-                    if (param[4+i].definition.identifier == p.ToUpper())
+                    if (param[DataForMassSplicer.INFO_DATA_COUNT+i].definition.identifier == p.ToUpper())
                     {
                         // The first per-fiber field decides the number of fibers; each later field
                         // is written into the same slots by position.
@@ -2375,7 +2372,6 @@ namespace DATACONNECTION
                             data.No[j].Err[data.No[j].ErrCount - 1] = errArray[x];
                         }
                     }
-                    isOk = true;
                     // Parsing stops at the ERR field; any fields after it in the string are
                     // ignored.
                     return;
@@ -2400,12 +2396,12 @@ namespace DATACONNECTION
         private String InverseErr(ParameterItem item)
         {
             string ret = null;
-            string[] obj = item.definition.StrToReceiveData(item.value.Split(','), "MODE_DEFAULT");
-            if (obj == null)
+            string[] codes = item.definition.StrToReceiveData(item.value.Split(','), "MODE_DEFAULT");
+            if (codes == null)
                 return null;
-            for (int i = 0; i < obj.Length; i++)
+            for (int i = 0; i < codes.Length; i++)
             {
-                ret += obj[i]+"-";
+                ret += codes[i]+"-";
             }
             return ret.Substring(0, ret.Length - 1);
         }
