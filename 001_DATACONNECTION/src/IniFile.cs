@@ -14,7 +14,7 @@ namespace DATACONNECTION
     static class IniFile
     {
         private const string INI_FILE_NAME = "C:\\Elnozo\\12Series\\DataConnection\\fsmdc.ini";
-        private const string INI_KEY_CODE = "fsmdc";	//キーワード
+        private const string INI_SECTION_NAME = "fsmdc";	//キーワード
 
         private const string WIN32_API_DLL = "kernel32.dll";
 
@@ -57,7 +57,7 @@ namespace DATACONNECTION
         private static string GetParameter(string keyName, string defaults)
         {
             System.Text.StringBuilder result = new System.Text.StringBuilder(1024);
-            if (0 == GetPrivateProfileString(INI_KEY_CODE, keyName, defaults, result, result.Capacity, INI_FILE_NAME))
+            if (0 == GetPrivateProfileString(INI_SECTION_NAME, keyName, defaults, result, result.Capacity, INI_FILE_NAME))
             {
                 // A missing key gets the default copied and returns non-zero. The message appears
                 // when a key exists but is empty while a non-empty default was given, e.g.
@@ -72,7 +72,7 @@ namespace DATACONNECTION
         /// </summary>
         private static void SetParameter(string keyName, string param)
         {
-            if (0 == WritePrivateProfileString(INI_KEY_CODE, keyName, param, INI_FILE_NAME))
+            if (0 == WritePrivateProfileString(INI_SECTION_NAME, keyName, param, INI_FILE_NAME))
             {
                 MessageBox.Show("Error : WritePrivateProfileString");
             }

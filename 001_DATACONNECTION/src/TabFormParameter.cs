@@ -11,7 +11,7 @@ namespace DATACONNECTION
 
         private System.Windows.Forms.TabControl TabWindow;
 
-        // Spspliception Window Construction
+        // Window Construction
         private TabPageParameter FrmSpliceMode;
         private TabPageParameter FrmHeaterMode;        
         private TabPageParameter FrmUtility;
@@ -50,7 +50,7 @@ namespace DATACONNECTION
         /// Step index shared by the download and upload chains; both reset it, so only one chain
         /// may run at a time.
         /// </summary>
-        private int count = 0;
+        private int chainStep = 0;
         private int childrenIndex;
         /// <summary>
         /// Shared by Save, Load and Excel; the workers read it after the click handler has set it.
@@ -65,7 +65,7 @@ namespace DATACONNECTION
         {            
             InitializeComponent();
 
-            //Captionol
+            //Caption
             this.Text = FsmText.TAB_CAPTION_SETTING;
 
             // main control TabControl
@@ -151,7 +151,7 @@ namespace DATACONNECTION
             
             // The default range matches the 0 to 100 percentages reported by the workers.
             toolStripProgressBar1.Minimum = 0;
-            toolStripProgressBar1.Maximum = 100;
+            toolStripProgressBar1.Maximum = ConstantValue.PERCENT_100;
         }
 
         private void TabWindow_SelectedIndexChanged(object sender, EventArgs e)
@@ -313,9 +313,9 @@ namespace DATACONNECTION
         /// Cascades to the three parameter tabs and the config tab, then applies the parent row
         /// rules last.
         /// </summary>
-        public void ButtonEnable(bool sw)
+        public void ButtonEnable(bool enable)
         {
-            if (sw)
+            if (enable)
             {
                 FrmSpliceMode.enableButtonsFromParent();
                 FrmHeaterMode.enableButtonsFromParent();
@@ -328,8 +328,8 @@ namespace DATACONNECTION
                 FrmUtility.disableButtonsFromParent();
             }
 
-            FrmConfig.ButtonEnable(sw);
-            ButtonEnableOfParent(sw);
+            FrmConfig.ButtonEnable(enable);
+            ButtonEnableOfParent(enable);
         }
 
         /// <summary>
@@ -338,14 +338,14 @@ namespace DATACONNECTION
         /// and Excel. Download and Upload need an attached splicer. With false, every button is
         /// simply disabled.
         /// </summary>
-        public void ButtonEnableOfParent(bool sw)
+        public void ButtonEnableOfParent(bool enable)
         {
             foreach (Button b in buttons_)
             {
-                b.Enabled = sw;
+                b.Enabled = enable;
             }            
 
-            if (sw)
+            if (enable)
             {
                 bool isDataCompleted = false;
 
@@ -386,7 +386,7 @@ namespace DATACONNECTION
         /// The attach state is read from FsmUSBComm.isAttached inside ButtonEnableOfParent, so the
         /// argument is not needed.
         /// </summary>
-        public void AttachOnNormalMode(bool sw)
+        public void AttachOnNormalMode(bool isAttached)
         {
             ButtonEnableOfParent(true);
         }
@@ -426,7 +426,7 @@ namespace DATACONNECTION
         {
             FsmUSBComm.StartTransfer();
             ButtonEnable(false);
-            count = 0;
+            chainStep = 0;
             frm_DownloadCompleated(false);
         }
 
@@ -435,11 +435,11 @@ namespace DATACONNECTION
         /// done, which starts the next step. Step 3 runs the config worker, whose completion
         /// handler ends the transfer. A true argument ends the chain at once.
         /// </summary>
-        void frm_DownloadCompleated(bool f)
+        void frm_DownloadCompleated(bool finished)
         {
-            if (f)//Compleated
+            if (finished)//Compleated
             {
-                count = 0;
+                chainStep = 0;
                 FsmUSBComm.EndTransfer();
                 ButtonEnable(true);
                 ProgressBarEnd();
@@ -447,14 +447,14 @@ namespace DATACONNECTION
             else
             {
                 ButtonEnable(false);
-                switch (count)
+                switch (chainStep)
                 {
                     case 0: FrmSpliceMode.ClickDownload(true); break;
                     case 1: FrmHeaterMode.ClickDownload(true); break;
                     case 2: FrmUtility.ClickDownload(true); break;
                     case 3: BackgroundConfigDown.RunWorkerAsync(); break;
                 }
-                count++;
+                chainStep++;
             }
         }
 
@@ -475,7 +475,7 @@ namespace DATACONNECTION
             }
 
             FsmUSBComm.StartTransfer();
-            count = 0;
+            chainStep = 0;
             frm_UploadCompleated(false);
         }
 
@@ -484,17 +484,17 @@ namespace DATACONNECTION
         /// transfer. Config blocks are not uploaded. A true argument (a tab failed) goes straight to
         /// step 3.
         /// </summary>
-        void frm_UploadCompleated(bool f)
+        void frm_UploadCompleated(bool finished)
         {
-            if (f)
-                count = 3;
+            if (finished)
+                chainStep = 3;
             ButtonEnable(false);
-            switch (count++)
+            switch (chainStep++)
             {                
                 case 0: FrmSpliceMode.ClickUpload(true); break;
                 case 1: FrmHeaterMode.ClickUpload(true); break;
                 case 2: FrmUtility.ClickUpload(true); break;                
-                case 3: count = 0;                        
+                case 3: chainStep = 0;                        
                         FsmUSBComm.EndTransfer(); 
                         ButtonEnable(true);
                         //Set Splice data... splice, Herter ... done.    
@@ -509,9 +509,9 @@ namespace DATACONNECTION
             // be zero, and eight steps must stay within the bar's Maximum of 100. Example: if the
             // sum were 8, each step is 100 / 8 = 12, the steps reach 96, and the final
             // ReportProgress fills it to 100.
-            int InvokeValue = 100 / (StateConfig.SECRET + StateConfig.FLUID + StateConfig.LENS_COMP_XM + StateConfig.LENS_COMP_XL + StateConfig.LENS_COMP_XH + StateConfig.LENS_COMP_YM + StateConfig.LENS_COMP_YL + StateConfig.LENS_COMP_YH);
+            int progressStep = ConstantValue.PERCENT_100 / (StateConfig.SECRET + StateConfig.FLUID + StateConfig.LENS_COMP_XM + StateConfig.LENS_COMP_XL + StateConfig.LENS_COMP_XH + StateConfig.LENS_COMP_YM + StateConfig.LENS_COMP_YL + StateConfig.LENS_COMP_YH);
             BackgroundConfigDown.WorkerReportsProgress = true;
-            this.Invoke(new Action<int, int, string>(ProgressBarStart), 0, 100, "Configuration");
+            this.Invoke(new Action<int, int, string>(ProgressBarStart), 0, ConstantValue.PERCENT_100, "Configuration");
 
             // Specification
             if (FsmParam.GetInformation())
@@ -531,65 +531,65 @@ namespace DATACONNECTION
             // failed step, so a partial download never stays in FsmParam.
             FsmParam.ResetConfig();
 
-            if (!SetBytBuf(FsmCommand.GET_CONFIG_SECRET, ref FsmParam.SecretBytBuf, 1024))
+            if (!SetBytBuf(FsmCommand.GET_CONFIG_SECRET, ref FsmParam.SecretBytBuf, FsmConst.DATA_SIZE_SECRET))
             {
                 e.Result = true;
                 return;
             }
-            this.Invoke(new Action<int>(ProgressBarUpdate), (++i) * InvokeValue);
+            this.Invoke(new Action<int>(ProgressBarUpdate), (++i) * progressStep);
 
-            if (!SetBytBuf(FsmCommand.GET_CONFIG_FLUID, ref FsmParam.FluidBytBuf, 1024))
+            if (!SetBytBuf(FsmCommand.GET_CONFIG_FLUID, ref FsmParam.FluidBytBuf, FsmConst.DATA_SIZE_FLUID))
             {
                 e.Result = true;
                 return;
             }
-            this.Invoke(new Action<int>(ProgressBarUpdate), (++i) * InvokeValue);
+            this.Invoke(new Action<int>(ProgressBarUpdate), (++i) * progressStep);
 
             // 렌즈얼라이먼트
             string w = FsmCommand.GET_OFFSETCOMP;
             // The command is GET_OFFSETCOMP, axis and range joined by "|". Blocks are fetched in
             // the order X then Y, and M, L, H within each axis.
-            if (!SetBytBuf(w + "|" + FsmParam.X + "|" + FsmParam.LensCompM, ref FsmParam.LensCompXMBytBuf, 10240))
+            if (!SetBytBuf(w + "|" + FsmParam.X + "|" + FsmParam.LensCompM, ref FsmParam.LensCompXMBytBuf, FsmConst.DATA_SIZE_LENS_COMP))
             {
                 e.Result = true;
                 return;
             }
-            this.Invoke(new Action<int>(ProgressBarUpdate), (++i) * InvokeValue);
+            this.Invoke(new Action<int>(ProgressBarUpdate), (++i) * progressStep);
                         
-            if (!SetBytBuf(w + "|" + FsmParam.X + "|" + FsmParam.LensCompL, ref FsmParam.LensCompXLBytBuf, 10240))
+            if (!SetBytBuf(w + "|" + FsmParam.X + "|" + FsmParam.LensCompL, ref FsmParam.LensCompXLBytBuf, FsmConst.DATA_SIZE_LENS_COMP))
             {
                 e.Result = true;
                 return;
             }
-            this.Invoke(new Action<int>(ProgressBarUpdate), (++i) * InvokeValue);
+            this.Invoke(new Action<int>(ProgressBarUpdate), (++i) * progressStep);
                         
-            if (!SetBytBuf(w + "|" + FsmParam.X + "|" + FsmParam.LensCompH, ref FsmParam.LensCompXHBytBuf, 10240))
+            if (!SetBytBuf(w + "|" + FsmParam.X + "|" + FsmParam.LensCompH, ref FsmParam.LensCompXHBytBuf, FsmConst.DATA_SIZE_LENS_COMP))
             {
                 e.Result = true;
                 return;
             }
-            this.Invoke(new Action<int>(ProgressBarUpdate), (++i) * InvokeValue);
+            this.Invoke(new Action<int>(ProgressBarUpdate), (++i) * progressStep);
                         
-            if (!SetBytBuf(w + "|" + FsmParam.Y + "|" + FsmParam.LensCompM, ref FsmParam.LensCompYMBytBuf, 10240))
+            if (!SetBytBuf(w + "|" + FsmParam.Y + "|" + FsmParam.LensCompM, ref FsmParam.LensCompYMBytBuf, FsmConst.DATA_SIZE_LENS_COMP))
             {
                 e.Result = true;
                 return;
             }
-            this.Invoke(new Action<int>(ProgressBarUpdate), (++i) * InvokeValue);
+            this.Invoke(new Action<int>(ProgressBarUpdate), (++i) * progressStep);
                         
-            if (!SetBytBuf(w + "|" + FsmParam.Y + "|" + FsmParam.LensCompL, ref FsmParam.LensCompYLBytBuf, 10240))
+            if (!SetBytBuf(w + "|" + FsmParam.Y + "|" + FsmParam.LensCompL, ref FsmParam.LensCompYLBytBuf, FsmConst.DATA_SIZE_LENS_COMP))
             {
                 e.Result = true;
                 return;
             }
-            this.Invoke(new Action<int>(ProgressBarUpdate), (++i) * InvokeValue);
+            this.Invoke(new Action<int>(ProgressBarUpdate), (++i) * progressStep);
                         
-            if (!SetBytBuf(w + "|" + FsmParam.Y + "|" + FsmParam.LensCompH, ref FsmParam.LensCompYHBytBuf, 10240))
+            if (!SetBytBuf(w + "|" + FsmParam.Y + "|" + FsmParam.LensCompH, ref FsmParam.LensCompYHBytBuf, FsmConst.DATA_SIZE_LENS_COMP))
             {
                 e.Result = true;
                 return;
             }
-            this.Invoke(new Action<int>(ProgressBarUpdate), (++i) * InvokeValue);
+            this.Invoke(new Action<int>(ProgressBarUpdate), (++i) * progressStep);
                         
             // Fills the bar, since the integer steps above may stop short of 100.
             BackgroundConfigDown.ReportProgress(ConstantValue.PERCENT_100);
@@ -660,8 +660,7 @@ namespace DATACONNECTION
 
             if (System.IO.File.Exists(saveloadFileName))
             {
-                string temp = "\"" + saveloadFileName + "\"";
-                if (FsmText.ShowOverwriteDialog(temp) == DialogResult.Cancel)
+                if (FsmText.ShowOverwriteDialog("\"" + saveloadFileName + "\"") == DialogResult.Cancel)
                 {
                     return;
                 }
@@ -727,7 +726,6 @@ namespace DATACONNECTION
             // in the loader.
             if (FsmParam.ConfigCheck())
             {
-                config_string = "";
                 // BitConverter gives "AB-CD-..." and dropping the dashes leaves two hex digits per
                 // byte. Example: 1024 bytes give 3071 characters, then 2048 after Replace; a
                 // 10240-byte lens block gives 20480.
@@ -740,7 +738,6 @@ namespace DATACONNECTION
                 setting_text += "\0Value";
                 setting_text += "\0Secret";
 
-                config_string = "";
                 config_string = BitConverter.ToString(FsmParam.FluidBytBuf);
                 config_string = config_string.Replace("-", "");
 
@@ -750,7 +747,6 @@ namespace DATACONNECTION
                 setting_text += "\0Value";
                 setting_text += "\0Fluid";
 
-                config_string = "";
                 config_string = BitConverter.ToString(FsmParam.LensCompXMBytBuf);
                 config_string = config_string.Replace("-", "");
 
@@ -760,7 +756,6 @@ namespace DATACONNECTION
                 setting_text += "\0Value";
                 setting_text += "\0AngleXM";
 
-                config_string = "";
                 config_string = BitConverter.ToString(FsmParam.LensCompXLBytBuf);
                 config_string = config_string.Replace("-", "");
 
@@ -770,7 +765,6 @@ namespace DATACONNECTION
                 setting_text += "\0Value";
                 setting_text += "\0AngleXL";
 
-                config_string = "";
                 config_string = BitConverter.ToString(FsmParam.LensCompXHBytBuf);
                 config_string = config_string.Replace("-", "");
 
@@ -780,7 +774,6 @@ namespace DATACONNECTION
                 setting_text += "\0Value";
                 setting_text += "\0AngleXH";
 
-                config_string = "";
                 config_string = BitConverter.ToString(FsmParam.LensCompYMBytBuf);
                 config_string = config_string.Replace("-", "");
 
@@ -790,7 +783,6 @@ namespace DATACONNECTION
                 setting_text += "\0Value";
                 setting_text += "\0AngleYM";
 
-                config_string = "";
                 config_string = BitConverter.ToString(FsmParam.LensCompYLBytBuf);
                 config_string = config_string.Replace("-", "");
 
@@ -800,7 +792,6 @@ namespace DATACONNECTION
                 setting_text += "\0Value";
                 setting_text += "\0AngleYL";
 
-                config_string = "";
                 config_string = BitConverter.ToString(FsmParam.LensCompYHBytBuf);
                 config_string = config_string.Replace("-", "");
 
@@ -814,7 +805,7 @@ namespace DATACONNECTION
             // ASCII keeps the "\0" markers as zero bytes; any non-ASCII character in the text
             // would become '?'.
             e.Result = System.Text.Encoding.ASCII.GetBytes(setting_text);
-            BackgroundSave.ReportProgress(100); 
+            BackgroundSave.ReportProgress(ConstantValue.PERCENT_100); 
 
             isCompleted = true;
         }
@@ -948,12 +939,12 @@ namespace DATACONNECTION
             LensCompYH = null;
             try
             {
-                string[] splitByInfor = content.Split(new string[] { "\0Information" }, StringSplitOptions.None);
+                string[] parts = content.Split(new string[] { "\0Information" }, StringSplitOptions.None);
                 // Without exactly two information markers info_ stays null, and the Split below
                 // throws. The catch turns that into a return with Result 1.
-                if (splitByInfor.Length == 3)
+                if (parts.Length == 3)
                 {
-                    info_ = splitByInfor[1];
+                    info_ = parts[1];
                 }                
                 string[] valuesInfo = info_.Split('|');       
                 Model_ = valuesInfo[0].Replace("Model=", "");
@@ -965,72 +956,72 @@ namespace DATACONNECTION
 
                 
                 // Splice mode
-                splitByInfor = content.Split(new string[] { "\0" + FrmSpliceMode.identifier_ }, StringSplitOptions.None);
-                if (splitByInfor.Length == 3)
+                parts = content.Split(new string[] { "\0" + FrmSpliceMode.identifier_ }, StringSplitOptions.None);
+                if (parts.Length == 3)
                 {
-                    settingSpliceMode = splitByInfor[1];
+                    settingSpliceMode = parts[1];
                 }
 
                 // Heater mode
-                splitByInfor = content.Split(new string[] { "\0" + FrmHeaterMode.identifier_ }, StringSplitOptions.None);
-                if (splitByInfor.Length == 3)
+                parts = content.Split(new string[] { "\0" + FrmHeaterMode.identifier_ }, StringSplitOptions.None);
+                if (parts.Length == 3)
                 {
-                    settingHeaterMode = splitByInfor[1];
+                    settingHeaterMode = parts[1];
                 }
                
                 // Utility
-                splitByInfor = content.Split(new string[] { "\0" + FrmUtility.identifier_ }, StringSplitOptions.None);
-                if (splitByInfor.Length == 3)
+                parts = content.Split(new string[] { "\0" + FrmUtility.identifier_ }, StringSplitOptions.None);
+                if (parts.Length == 3)
                 {
-                    settingUtility = splitByInfor[1];
+                    settingUtility = parts[1];
                 }
 
-                splitByInfor = content.Split(new string[] { "\0Secret" }, StringSplitOptions.None);
-                if (splitByInfor.Length == 3)
+                parts = content.Split(new string[] { "\0Secret" }, StringSplitOptions.None);
+                if (parts.Length == 3)
                 {
-                    ConfigSecret = splitByInfor[1];
+                    ConfigSecret = parts[1];
                 }
 
-                splitByInfor = content.Split(new string[] { "\0Fluid" }, StringSplitOptions.None);
-                if (splitByInfor.Length == 3)
+                parts = content.Split(new string[] { "\0Fluid" }, StringSplitOptions.None);
+                if (parts.Length == 3)
                 {
-                    ConfigFluid = splitByInfor[1];
+                    ConfigFluid = parts[1];
                 }
 
-                splitByInfor = content.Split(new string[] { "\0AngleXM" }, StringSplitOptions.None);
-                if (splitByInfor.Length == 3)
+                parts = content.Split(new string[] { "\0AngleXM" }, StringSplitOptions.None);
+                if (parts.Length == 3)
                 {
-                    LensCompXM = splitByInfor[1];
+                    LensCompXM = parts[1];
                 }
 
-                splitByInfor = content.Split(new string[] { "\0AngleXL" }, StringSplitOptions.None);
-                if (splitByInfor.Length == 3)
+                parts = content.Split(new string[] { "\0AngleXL" }, StringSplitOptions.None);
+                if (parts.Length == 3)
                 {
-                    LensCompXL = splitByInfor[1];
+                    LensCompXL = parts[1];
                 }
 
-                splitByInfor = content.Split(new string[] { "\0AngleXH" }, StringSplitOptions.None);
-                if (splitByInfor.Length == 3)
+                parts = content.Split(new string[] { "\0AngleXH" }, StringSplitOptions.None);
+                if (parts.Length == 3)
                 {
-                    LensCompXH = splitByInfor[1];
+                    LensCompXH = parts[1];
                 }
 
-                splitByInfor = content.Split(new string[] { "\0AngleYM" }, StringSplitOptions.None);
-                if (splitByInfor.Length == 3)
+                parts = content.Split(new string[] { "\0AngleYM" }, StringSplitOptions.None);
+                if (parts.Length == 3)
                 {
-                    LensCompYM = splitByInfor[1];
+                    LensCompYM = parts[1];
                 }
 
-                splitByInfor = content.Split(new string[] { "\0AngleYL" }, StringSplitOptions.None);
-                if (splitByInfor.Length == 3)
+                parts = content.Split(new string[] { "\0AngleYL" }, StringSplitOptions.None);
+                if (parts.Length == 3)
                 {
-                    LensCompYL = splitByInfor[1];
+                    LensCompYL = parts[1];
                 }
 
-                splitByInfor = content.Split(new string[] { "\0AngleYH" }, StringSplitOptions.None);
-                if (splitByInfor.Length == 3)
+                parts = content.Split(new string[] { "\0AngleYH" }, StringSplitOptions.None);
+                if (parts.Length == 3)
                 {
-                    LensCompYH = splitByInfor[1];
+                    LensCompYH = parts[1];
                 }
 
             }
@@ -1125,50 +1116,50 @@ namespace DATACONNECTION
                 // Blocks are loaded only when all eight are present; otherwise config stays
                 // cleared and the load still succeeds. Sizes must match those written by the
                 // download.
-                if (!ConfigDataSet(ConfigSecret, ref FsmParam.SecretBytBuf, 1024))
+                if (!ConfigDataSet(ConfigSecret, ref FsmParam.SecretBytBuf, FsmConst.DATA_SIZE_SECRET))
                 {
                     e.Result = -1;
                     return;
                 }                
 
                 //Configuration - Fluid
-                if (!ConfigDataSet(ConfigFluid, ref FsmParam.FluidBytBuf, 1024))
+                if (!ConfigDataSet(ConfigFluid, ref FsmParam.FluidBytBuf, FsmConst.DATA_SIZE_FLUID))
                 {
                     e.Result = -1;
                     return;
                 }
 
-                if (!ConfigDataSet(LensCompXM, ref FsmParam.LensCompXMBytBuf, 10240))
+                if (!ConfigDataSet(LensCompXM, ref FsmParam.LensCompXMBytBuf, FsmConst.DATA_SIZE_LENS_COMP))
                 {
                     e.Result = -1;
                     return;
                 }
 
-                if (!ConfigDataSet(LensCompXL, ref FsmParam.LensCompXLBytBuf, 10240))
+                if (!ConfigDataSet(LensCompXL, ref FsmParam.LensCompXLBytBuf, FsmConst.DATA_SIZE_LENS_COMP))
                 {
                     e.Result = -1;
                     return;
                 }
 
-                if (!ConfigDataSet(LensCompXH, ref FsmParam.LensCompXHBytBuf, 10240))
+                if (!ConfigDataSet(LensCompXH, ref FsmParam.LensCompXHBytBuf, FsmConst.DATA_SIZE_LENS_COMP))
                 {
                     e.Result = -1;
                     return;
                 }
 
-                if (!ConfigDataSet(LensCompYM, ref FsmParam.LensCompYMBytBuf, 10240))
+                if (!ConfigDataSet(LensCompYM, ref FsmParam.LensCompYMBytBuf, FsmConst.DATA_SIZE_LENS_COMP))
                 {
                     e.Result = -1;
                     return;
                 }
 
-                if (!ConfigDataSet(LensCompYL, ref FsmParam.LensCompYLBytBuf, 10240))
+                if (!ConfigDataSet(LensCompYL, ref FsmParam.LensCompYLBytBuf, FsmConst.DATA_SIZE_LENS_COMP))
                 {
                     e.Result = -1;
                     return;
                 }
 
-                if (!ConfigDataSet(LensCompYH, ref FsmParam.LensCompYHBytBuf, 10240))
+                if (!ConfigDataSet(LensCompYH, ref FsmParam.LensCompYHBytBuf, FsmConst.DATA_SIZE_LENS_COMP))
                 {
                     e.Result = -1;
                     return;
@@ -1176,7 +1167,7 @@ namespace DATACONNECTION
             }
 
             e.Result = 0;
-            BackgroundLoad.ReportProgress(100);
+            BackgroundLoad.ReportProgress(ConstantValue.PERCENT_100);
         }
 
         private void BackgroundLoad_RunWorkerCompleted(object sender, System.ComponentModel.RunWorkerCompletedEventArgs e)
@@ -1223,7 +1214,7 @@ namespace DATACONNECTION
         /// blank serial skips the serial check. Both are tested as substrings of the saved
         /// information text.
         /// </summary>
-        private bool InfoCheck(string str)
+        private bool InfoCheck(string info)
         {
             if (FsmParam.GetInformation())
             {
@@ -1238,12 +1229,12 @@ namespace DATACONNECTION
                 return true;
             }
 
-            if ((str.IndexOf("Model=" + modelName) < 0) && (modelName != "UNKNOWN"))
+            if ((info.IndexOf("Model=" + modelName) < 0) && (modelName != "UNKNOWN"))
             {
                 return true;
             }
 
-            if ((str.IndexOf("Serial=" + serialNum) < 0) && (!serialNum.Replace(" ", "").Equals("")))
+            if ((info.IndexOf("Serial=" + serialNum) < 0) && (!serialNum.Replace(" ", "").Equals("")))
             {
                 return true;
             }
@@ -1263,7 +1254,6 @@ namespace DATACONNECTION
 
             return true;
         }
-        /** Main 셋팅 **/
         /// <summary>
         /// 설정파일에서 자료를 얻는다.
         /// </summary>
@@ -1273,19 +1263,19 @@ namespace DATACONNECTION
         /// <returns></returns>
         private bool ConfigDataSet(String strData, ref byte[] buffer, int size)
         {
-            byte[] separatedData = new byte[size]; 
+            byte[] bytes = new byte[size]; 
             string[] valuesInfo = strData.Split(new string[] { "\0Info" }, StringSplitOptions.None);
             string valueInfo = valuesInfo[1];
             string[] valuesValue = strData.Split(new string[] { "\0Value" }, StringSplitOptions.None);
-            string valueValue = valuesValue[1];
+            string hexText = valuesValue[1];
 
-            for (int i = 0; i < separatedData.Length; i++)
+            for (int i = 0; i < bytes.Length; i++)
             {
-                separatedData[i] = Convert.ToByte(valueValue.Substring(i * 2, 2), 16);
+                bytes[i] = Convert.ToByte(hexText.Substring(i * 2, 2), 16);
             }
 
             buffer = new byte[size];
-            System.Array.Copy(separatedData, buffer, size);
+            System.Array.Copy(bytes, buffer, size);
 
             return true;            
         }

@@ -40,7 +40,7 @@ namespace DATACONNECTION
             backGroundConfig.RunWorkerCompleted += new RunWorkerCompletedEventHandler(backGroundConfig_RunWorkerCompleted);
 
             //位置調整
-            this.Resize += new EventHandler(TabpageConfig_Resize); ;
+            this.Resize += new EventHandler(TabpageConfig_Resize);
             TabpageConfig_Resize(null, null);
 
             //USB通信状態を受取る
@@ -95,24 +95,24 @@ namespace DATACONNECTION
         {
             // The config button is always disabled on attach or detach, until ButtonEnable
             // recomputes it.
-            btnUnlock.Enabled = (bool)isAttached;
+            btnUnlock.Enabled = isAttached;
             btnConfig.Enabled = false;
         }
 
         //通信状態によってボタンを使用可能か判定する
-        public void ButtonEnable(bool sw)
+        public void ButtonEnable(bool enable)
         {
-            btnUnlock.Enabled = sw && FsmUSBComm.isAttached;
-            btnConfig.Enabled = sw && FsmParam.ConfigCheck();
+            btnUnlock.Enabled = enable && FsmUSBComm.isAttached;
+            btnConfig.Enabled = enable && FsmParam.ConfigCheck();
         }
 
         //アンロックコードを送信
         void btnUnlock_Click(object sender, EventArgs e)
         {
-            string pw = txtBoxPW.Text;
+            string keyword = txtBoxPW.Text;
             // The keyword must be exactly 40 characters; anything else is refused before any USB
             // traffic.
-            if (pw.Length != 40)
+            if (keyword.Length != 40)
             {
                 txtBoxPW.Focus();
                 FsmText.ShowErrorMessage(FsmText.ERROR_INPUT, "Data Connection");
@@ -122,7 +122,7 @@ namespace DATACONNECTION
             //処理中を宣言する
             IsTransferring = true;
 
-            string command = "!BPSLC|" + pw;
+            string command = "!BPSLC|" + keyword;
             // This call blocks the UI thread. A true return is handled as failure here, as in the
             // config sends.
             if (FsmUSBComm.SendTextAndReceiveResponse(command, 1000))
@@ -159,7 +159,7 @@ namespace DATACONNECTION
             // the worker is already busy.
             ButtonEnable(false);
 
-            Invoke(progressStart, new object[] { 0, 100, "[ Config ] " + FsmText.STATUS_SENDING });
+            Invoke(progressStart, new object[] { 0, ConstantValue.PERCENT_100, "[ Config ] " + FsmText.STATUS_SENDING });
             backGroundConfig.RunWorkerAsync();
         }
 
@@ -169,10 +169,10 @@ namespace DATACONNECTION
             // This must be true before ReportProgress below, or that call throws
             // InvalidOperationException.
             backGroundConfig.WorkerReportsProgress = true;
-            int count = 0;
+            int sentCount = 0;
             // Integer division gives 12, so the bar steps 12, 24 … 84 and then jumps to 100 after
             // the eighth table.
-            int y = 100 / 8;
+            int progressStep = 100 / 8;
             // True means a send failed; it stays false only when every send returned false.
             e.Result = false;
 
@@ -198,7 +198,7 @@ namespace DATACONNECTION
                 }
                 // The ProgressChanged handler is empty, so progress reaches the UI by Invoke on
                 // the parent's delegate.
-                Invoke(progressUpdate, new object[] { ++count * y });
+                Invoke(progressUpdate, new object[] { ++sentCount * progressStep });
 
                 //fluid 送信
                 if (FsmUSBComm.SendTextAndBinaryAndReceiveResponse("?SETCONFIGFLUID",
@@ -208,7 +208,7 @@ namespace DATACONNECTION
                     e.Result = true;
                     return;
                 }
-                Invoke(progressUpdate, new object[] { ++count * y });
+                Invoke(progressUpdate, new object[] { ++sentCount * progressStep });
 
                 //offsetcomp送信
                 if (FsmUSBComm.SendTextAndBinaryAndReceiveResponse(prefixOffsetComp + "|X|0",
@@ -218,7 +218,7 @@ namespace DATACONNECTION
                     e.Result = true;
                     return;
                 }
-                Invoke(progressUpdate, new object[] { ++count * y });
+                Invoke(progressUpdate, new object[] { ++sentCount * progressStep });
 
                 if (FsmUSBComm.SendTextAndBinaryAndReceiveResponse(prefixOffsetComp + "|X|1",
                                                                     FsmParam.LensCompXLBytBuf,
@@ -227,7 +227,7 @@ namespace DATACONNECTION
                     e.Result = true;
                     return;
                 }
-                Invoke(progressUpdate, new object[] { ++count * y });
+                Invoke(progressUpdate, new object[] { ++sentCount * progressStep });
 
                 if (FsmUSBComm.SendTextAndBinaryAndReceiveResponse(prefixOffsetComp + "|X|2",
                                                                    FsmParam.LensCompXHBytBuf,
@@ -236,7 +236,7 @@ namespace DATACONNECTION
                     e.Result = true;
                     return;
                 }
-                Invoke(progressUpdate, new object[] { ++count * y });
+                Invoke(progressUpdate, new object[] { ++sentCount * progressStep });
 
                 if (FsmUSBComm.SendTextAndBinaryAndReceiveResponse(prefixOffsetComp + "|Y|0",
                                                                    FsmParam.LensCompYMBytBuf,
@@ -245,7 +245,7 @@ namespace DATACONNECTION
                     e.Result = true;
                     return;
                 }
-                Invoke(progressUpdate, new object[] { ++count * y });
+                Invoke(progressUpdate, new object[] { ++sentCount * progressStep });
 
                 if (FsmUSBComm.SendTextAndBinaryAndReceiveResponse(prefixOffsetComp + "|Y|1",
                                                                     FsmParam.LensCompYLBytBuf,
@@ -254,7 +254,7 @@ namespace DATACONNECTION
                     e.Result = true;
                     return;
                 }
-                Invoke(progressUpdate, new object[] { ++count * y });
+                Invoke(progressUpdate, new object[] { ++sentCount * progressStep });
 
                 if (FsmUSBComm.SendTextAndBinaryAndReceiveResponse(prefixOffsetComp + "|Y|2",
                                                                     FsmParam.LensCompYHBytBuf,
@@ -263,9 +263,9 @@ namespace DATACONNECTION
                     e.Result = true;
                     return;
                 }
-                Invoke(progressUpdate, new object[] { 100 });
+                Invoke(progressUpdate, new object[] { ConstantValue.PERCENT_100 });
             }
-            backGroundConfig.ReportProgress(100);
+            backGroundConfig.ReportProgress(ConstantValue.PERCENT_100);
         }
 
         //処理状況をフォームに反映する
