@@ -55,19 +55,19 @@ namespace DATACONNECTION
             try
             {
                 int remainder;
-                int cons;
+                int quotient;
                 int index;
                 int circleCount;
-                int fileSize;
+                int length;
 
                 //入力値を取得
-                fileSize = inputBuffer.Length;
-                outputBuffer = new byte[fileSize];
+                length = inputBuffer.Length;
+                outputBuffer = new byte[length];
 
                 //商を取得
-                cons = fileSize / interval;
+                quotient = length / interval;
                 //余りを取得
-                remainder = fileSize % interval;
+                remainder = length % interval;
 
                 //書込み処理の場合
                 if (isShuffle)
@@ -76,18 +76,18 @@ namespace DATACONNECTION
                     for (int i = 0; i < remainder; i++)
                     {
                         //出力値に入力値を代入
-                        outputBuffer[i] = inputBuffer[fileSize - (i + 1)];
+                        outputBuffer[i] = inputBuffer[length - (i + 1)];
                     }
                     //書き込みシャッフル回数だけループ
                     for (int j = 0; j < interval; j++)
                     {
                         //商の数だけループ
-                        for (int k = 0; k < cons; k++)
+                        for (int k = 0; k < quotient; k++)
                         {
                             //配列添字の取得
                             index = ((k + 1) * interval) - (j + 1) + remainder;
                             //ループ数の取得
-                            circleCount = (j * cons) + k;
+                            circleCount = (j * quotient) + k;
                             //出力値に入力値を代入
                             outputBuffer[index] = inputBuffer[circleCount];
                         }
@@ -100,18 +100,18 @@ namespace DATACONNECTION
                     for (int i = 0; i < remainder; i++)
                     {
                         //出力値に入力値を代入
-                        outputBuffer[fileSize - (i + 1)] = inputBuffer[i];
+                        outputBuffer[length - (i + 1)] = inputBuffer[i];
                     }
                     //読込みシャッフル回数だけループ
                     for (int j = 0; j < interval; j++)
                     {
                         //商の数だけループ
-                        for (int k = 0; k < cons; k++)
+                        for (int k = 0; k < quotient; k++)
                         {
                             //配列添字の取得
                             index = ((k + 1) * interval) - (j + 1) + remainder;
                             //ループ数の取得
-                            circleCount = (j * cons) + k;
+                            circleCount = (j * quotient) + k;
                             //出力値に入力値を代入
                             outputBuffer[circleCount] = inputBuffer[index];
                         }

@@ -303,7 +303,7 @@ namespace DATACONNECTION
 				}
 				try
 				{
-					StartProgress(0, 100, null);
+					StartProgress(0, ConstantValue.PERCENT_100, null);
 					downloadPhase = 0;
 					webClient.DownloadDataAsync(new Uri(urlUpdateServer + VersionManager.firmwareLocation + urlDummy));
 				}
@@ -412,14 +412,14 @@ namespace DATACONNECTION
 
 		/// <summary>
 		/// GetUpdateInformationAsync()が終了した後、後処理を行います。
-		/// （呼出元には、asyncInformationChecker_RunWorkerCompleted）
+		/// （呼出元には、asyncInformationChecker.RunWorkerCompleted）
 		/// </summary>
 		private void AfterGettingUpdateInformation(object sender, RunWorkerCompletedEventArgs e)
 		{
-			bool ret;
+			bool isUpdateHandled;
 			DelTouchControl invokeApplyFirmware = null;
 
-			ret = false;
+			isUpdateHandled = false;
 
 			if (VersionManager.isNewerPcSoftwareFound)
 			{
@@ -433,7 +433,7 @@ namespace DATACONNECTION
 					if (FsmText.ShowQuestionMessage(FsmText.MESSAGE_UPDATE_ITSSELF, FsmText.MESSAGE_NEW_PC_APPLICATION_FOUND))
 					{
 						RenewStatus(EnUpgradeState.STATE_UPDATE_PC_SOFTWARE);
-						ret = UpdatePcSoftware();	// it closes the window itself when started up
+						isUpdateHandled = UpdatePcSoftware();	// it closes the window itself when started up
 					}
 				}
 			}
@@ -446,7 +446,7 @@ namespace DATACONNECTION
 				if (FsmText.ShowQuestionMessage(FsmText.MESSAGE_NEW_FIRMWARE_FOUND_AND_ASK, FsmText.MESSAGE_TITLE))
 				{
 					RenewStatus(EnUpgradeState.STATE_IDLE);
-					ret = true;
+					isUpdateHandled = true;
 					if (invokeApplyFirmware == null)
 						invokeApplyFirmware = () => { DownloadAndUpgrade(null, null); };
 					Invoke(invokeApplyFirmware);
@@ -455,7 +455,7 @@ namespace DATACONNECTION
 
 			RenewStatus(EnUpgradeState.STATE_IDLE);
 
-			if (isStartUp && !ret)
+			if (isStartUp && !isUpdateHandled)
 				CloseMainForm();
 		}
 
@@ -485,7 +485,7 @@ namespace DATACONNECTION
 		private void EndProgress()
 		{
 			progressBar.Minimum = 0;
-			progressBar.Maximum = 100;
+			progressBar.Maximum = ConstantValue.PERCENT_100;
 			progressBar.Value = 0;
 			Application.DoEvents();
 		}
@@ -805,7 +805,7 @@ namespace DATACONNECTION
 			}
 			try
 			{
-				StartProgress(0, 100, null);
+				StartProgress(0, ConstantValue.PERCENT_100, null);
 				downloadPhase = 1;
 				webClient.DownloadDataAsync(new Uri(urlUpdateServer + VersionManager.firmwareLocation + urlDummy));
 			}
@@ -997,16 +997,15 @@ namespace DATACONNECTION
 		/// <returns>失敗した場合は、true</returns>
 		private bool ExtractAndLoadData(byte[] buffer, bool isNewData)
 		{
-			byte[] tmp = buffer;
-			byte[] data;
-			if (SELNODORFileHandler.ShuffleEX(tmp, out data, false, 3))
-				return true;
-
 			byte[] gzipData;
-			if (SELNODORFileHandler.GZipDecompress(data, out gzipData))
+			if (SELNODORFileHandler.ShuffleEX(buffer, out gzipData, false, 3))
 				return true;
 
-			if (pcug_.LoadMotFile(gzipData, isNewData)) // 引数がtrueならば、新しいポインタを指す
+			byte[] motData;
+			if (SELNODORFileHandler.GZipDecompress(gzipData, out motData))
+				return true;
+
+			if (pcug_.LoadMotFile(motData, isNewData)) // 引数がtrueならば、新しいポインタを指す
 				return true;
 
 			return false;
@@ -1027,9 +1026,9 @@ namespace DATACONNECTION
 				FsmUSBComm.EndTransfer();
 				return;
 			}
-			bool ret = pcug_.DoUpgrade();
+			bool failed = pcug_.DoUpgrade();
 			FsmUSBComm.EndTransfer();
-			if (ret)
+			if (failed)
 			{
 				FsmText.ShowErrorMessage(FsmText.ERROR_FAILED_UPGRADING_FIRMWARE, FsmText.MESSAGE_TITLE);
 				EndProgress();

@@ -131,7 +131,7 @@ namespace DATACONNECTION
         {
             get { return latestFirmware_.directory + latestFirmware_.filenameMsg; }
         }
-        static bool isNetworkConnected { get { return !System.Net.NetworkInformation.NetworkInterface.GetIsNetworkAvailable(); } }
+        static bool isNetworkUnavailable { get { return !System.Net.NetworkInformation.NetworkInterface.GetIsNetworkAvailable(); } }
         public static string lastFirmwareUpdateDate { get { return latestFirmware_.date; } }
         public static string lastPcApllicationUpdateDate { get { return latestPcSoftware_.date; } }
 
@@ -168,7 +168,7 @@ namespace DATACONNECTION
             latestPcSoftware_.isChecked = false;
 
             XmlDocument xmlDoc = new XmlDocument();
-            if (isNetworkConnected) return true;    // errormessage
+            if (isNetworkUnavailable) return true;    // errormessage
 
             try
             {
@@ -232,7 +232,7 @@ namespace DATACONNECTION
             if (FsmUSBComm.isUpgradeMode)
             {
                 if (pcugObj == null) return true;
-                byte[] responseDevicePara = pcugObj.GetInformation(36);
+                byte[] responseDevicePara = pcugObj.GetInformation(FsmPCUGConst.COMMAND_FOR_VERSION);
 
                 if (responseDevicePara == null) return true;
                 currentFirmwareVersion_ = pcugObj.ByteToVersion(responseDevicePara,0);
