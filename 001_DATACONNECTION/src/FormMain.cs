@@ -79,8 +79,7 @@ namespace DATACONNECTION
             AddMainPanelToTabPage(new TabFormMemory());
             AddMainPanelToTabPage(new TabFormParameter());
             AddMainPanelToTabPage(new TabFormLiveVideo());
-            TabFormUpgrade upgradeTab = new TabFormUpgrade(new DelSelectTab(this.SelectTab), new DelCloseMainForm(this.CloseForm));
-            AddMainPanelToTabPage(upgradeTab);
+            AddMainPanelToTabPage(new TabFormUpgrade(new DelSelectTab(this.SelectTab), new DelCloseMainForm(this.CloseForm)));
 
             string[] startUpParameters = Environment.GetCommandLineArgs();
             // Element 0 is the executable path, so index 1 is the first user argument. SetStartup
@@ -303,9 +302,7 @@ namespace DATACONNECTION
         private void ShowPasswordForm()
         {
             FormPassword form = new FormPassword();
-            DialogResult res = form.ShowDialog();
-
-            if (res.Equals(DialogResult.OK))
+            if (form.ShowDialog().Equals(DialogResult.OK))
             {
                 ShowSecret();
             }                      

@@ -37,10 +37,10 @@ namespace DATACONNECTION
             }
             else
             {
-                Process p = GetPreviousProcess();
-                if (p != null)
-                    if (p.MainWindowHandle != IntPtr.Zero)
-                        WakeupWindow(p.MainWindowHandle);
+                Process previousProcess = GetPreviousProcess();
+                if (previousProcess != null)
+                    if (previousProcess.MainWindowHandle != IntPtr.Zero)
+                        WakeupWindow(previousProcess.MainWindowHandle);
             }
             mutexObject.Close();
         }

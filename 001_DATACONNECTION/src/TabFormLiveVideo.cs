@@ -1,4 +1,8 @@
-using System;using System.Drawing;using System.Windows.Forms;using System.Collections;using System.Collections.Generic;
+using System;
+using System.Drawing;
+using System.Windows.Forms;
+using System.Collections;
+using System.Collections.Generic;
 namespace DATACONNECTION
 {
 	public partial class TabFormLiveVideo : Form , ITabPanel
@@ -9,7 +13,7 @@ namespace DATACONNECTION
    private int DefaultHeight;
    private TabPage tabPage_;
 	
-	#endregion' ATTRIBUTES
+	#endregion DECLARATIONS
 
 	
 
@@ -22,7 +26,7 @@ namespace DATACONNECTION
 			    btnStartStop.Text = FsmText.BUTTON_START_VIDEO;
                 chkBoxRotation.Text = FsmText.CHECKBOX_ROTATE;
                 this.Text = FsmText.TAB_CAPTION_LIVE_VIDEO;
-                SetIni();
+                ClearLiveImages();
                 // This reads the Tags set in InitializeComponent, so it must run after it.
                 SetpPictureBox();
                 this.Resize += FormVideoPanel_Resize;
@@ -55,11 +59,11 @@ namespace DATACONNECTION
 	public Panel mainPanel { get {return panelMain;} }
 	public TabPage tabPage { set { tabPage_ = value; } }
 
-		#endregion' PROPERTIES
+		#endregion PROPERTIES
 
 #region CLICK_EVENT_HANDLER
   public event EventHandler CloseButtonClicked;
-#endregion' CLICK_EVENT_HANDLER
+#endregion CLICK_EVENT_HANDLER
 
 #region LOCAL_FUNCTION
 private void ToggleButtonLabel(bool isOn)
@@ -79,18 +83,18 @@ pictureBoxR.Image = null;
 }
 } //End PrivateFunction
 
-#endregion' LOCAL_FUNCTION
+#endregion LOCAL_FUNCTION
 
 #region EVENT_HANDLER
 private PictureBox[] pbL = new PictureBox[16];//Deklarasi Left Pictureboxes
 private PictureBox[] pbR = new PictureBox[16];//Deklarasi Right Pictureboxes
 
-private ArrayList MyButtons;
+private ArrayList keyButtons;
 
  private void FormVidelPanel_Load(object sender, EventArgs e)
 {
 FsmUSBComm.isVideoOn = false;
-MyButtons = new ArrayList();
+keyButtons = new ArrayList();
 
 foreach (Control c in panelMain.Controls)
 {
@@ -106,7 +110,7 @@ foreach (Control c in panelMain.Controls)
         b.Click += new EventHandler(Button_Click);
 
         //add to dynamic list
-        MyButtons.Add(b);
+        keyButtons.Add(b);
     }
     else if (c.GetType().Equals(typeof(Panel)))
     {
@@ -123,7 +127,7 @@ foreach (Control c in panelMain.Controls)
                 b.Click += new EventHandler(Button_Click);
 
                 //add to dynamic list
-                MyButtons.Add(b);
+                keyButtons.Add(b);
             }
         }
     }
@@ -195,19 +199,19 @@ pictureBoxR.Image = null;
         }
     }
 
-#endregion' EVENT_HANDLER
+#endregion EVENT_HANDLER
              #region Event Handler
              //Private Functions************************************************************
              private void EnableButtons(bool isAttached)
         {
             // Attach events can arrive before Load has built the list; they are ignored until
             // then.
-            if (MyButtons == null)
+            if (keyButtons == null)
             {
                 return;
             }
             DelTouchControl deltouch = null;
-            foreach (Button b in MyButtons)
+            foreach (Button b in keyButtons)
             {
                 Button button = b;
                 // The loop copy is what the delegate captures, so each delegate sets its own
@@ -219,11 +223,11 @@ pictureBoxR.Image = null;
 
         private void DisableButtonsDuringTransfer(bool isTransferring)
         {
-            if (MyButtons == null)
+            if (keyButtons == null)
             {
                 return;
             }
-            foreach (Button b in MyButtons)
+            foreach (Button b in keyButtons)
             {
                 b.Enabled = !isTransferring; //disable during transfer
             }
@@ -523,7 +527,7 @@ pictureBoxR.Image = null;
 
         #endregion Key Sheet PictureBox function
 
-        private void SetIni()
+        private void ClearLiveImages()
         {
             //Image Set
             pictureBoxL.Image = null;

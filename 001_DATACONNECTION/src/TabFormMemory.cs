@@ -172,32 +172,32 @@ namespace DATACONNECTION
 		/// Camera Imageに関わらず被継承クラスから呼ばれる前なので
 		/// Tabへの登録など禁止
 		/// </summary>
-		private void CreateLinkForFormImage(TabPageCameraImage frm,string title)
+		private void CreateLinkForFormImage(TabPageCameraImage page,string title)
 		{
-			frm.Text = title;
-			frm.DownloadCompleated += new TabPageCameraImage.CompleatedThread(this.FrmMemoryImage_DownloadCompleated);
+			page.Text = title;
+			page.DownloadCompleated += new TabPageCameraImage.CompleatedThread(this.FrmMemoryImage_DownloadCompleated);
 		}
 
 		private void FormMemory_Load(object sender,EventArgs e)
 		{
-			TabPageParameter t;
+			TabPageParameter spliceResultPage;
 			
-			t = new TabPageParameter(FsmText.TAB_CAPTION_SPLICE_RESULT, FsmCommnad.ID_MEMORY, this);
-			t.SetIndexRange(false, 1, 2000);
-			TabWindow.TabPages.Add(t);
-			t.progressStart +=new DelStartProgress(ProgressBarStart);
-			t.progressUpdate +=new DelReportProgress(ProgressBarUpdate);
-			t.progressEnd +=new DelEndProgress(ProgressBarEnd);
-			t.progressStart +=new DelStartProgress(ProgressBarStart);
-			t.progressUpdate +=new DelReportProgress(ProgressBarUpdate);
-			t.progressEnd +=new DelEndProgress(ProgressBarEnd);
-			TabPageCameraImage i = new TabPageCameraImage();
-			CreateLinkForFormImage(i, FsmText.TAB_CAPTION_CAMERA_IMAGE);
-			i.SetModeNumberRange(1, 100);
-			TabWindow.TabPages.Add(i);
-			i.progressStart +=new DelStartProgress(ProgressBarStart);
-			i.progressUpdate +=new DelReportProgress(ProgressBarUpdate);
-			i.progressEnd +=new DelEndProgress(ProgressBarEnd);
+			spliceResultPage = new TabPageParameter(FsmText.TAB_CAPTION_SPLICE_RESULT, FsmCommnad.ID_MEMORY, this);
+			spliceResultPage.SetIndexRange(false, 1, FsmConst.MAX_MEMORY_COUNT);
+			TabWindow.TabPages.Add(spliceResultPage);
+			spliceResultPage.progressStart +=new DelStartProgress(ProgressBarStart);
+			spliceResultPage.progressUpdate +=new DelReportProgress(ProgressBarUpdate);
+			spliceResultPage.progressEnd +=new DelEndProgress(ProgressBarEnd);
+			spliceResultPage.progressStart +=new DelStartProgress(ProgressBarStart);
+			spliceResultPage.progressUpdate +=new DelReportProgress(ProgressBarUpdate);
+			spliceResultPage.progressEnd +=new DelEndProgress(ProgressBarEnd);
+			TabPageCameraImage cameraImagePage = new TabPageCameraImage();
+			CreateLinkForFormImage(cameraImagePage, FsmText.TAB_CAPTION_CAMERA_IMAGE);
+			cameraImagePage.SetModeNumberRange(1, FsmConst.MAX_IMAGE_COUNT);
+			TabWindow.TabPages.Add(cameraImagePage);
+			cameraImagePage.progressStart +=new DelStartProgress(ProgressBarStart);
+			cameraImagePage.progressUpdate +=new DelReportProgress(ProgressBarUpdate);
+			cameraImagePage.progressEnd +=new DelEndProgress(ProgressBarEnd);
 			// panelMain_Resize later resets Location to (0, 4) on every panel resize.
 			TabWindow.Location = DCVisual.Tab.ADJUST_LOCATION_SUB;
 		}

@@ -21,7 +21,7 @@ namespace DATACONNECTION
         /// Fixes the size of the panel pool and of the selection flags in SetImageNo, so no image
         /// number above this can be shown.
         /// </summary>
-        private const int MEMORY_IMAGE_COUNT = 100;//画像読み込み最大数
+        private const int MEMORY_IMAGE_COUNT = FsmConst.MAX_IMAGE_COUNT;//画像読み込み最大数
 
         private const int DEFAULT_TIMEOUT = 6000;
 
@@ -103,13 +103,11 @@ namespace DATACONNECTION
             {
                 // Interlocked keeps reads and writes from the worker and the UI thread consistent;
                 // 1 means transferring and 0 means idle.
-                long val = System.Threading.Interlocked.Read(ref _TransferStatusValue);
-                return val == 1;
+                return System.Threading.Interlocked.Read(ref _TransferStatusValue) == 1;
             }
             set
             {
-                long val = (value ? 1 : 0);
-                System.Threading.Interlocked.Exchange(ref _TransferStatusValue, val);
+                System.Threading.Interlocked.Exchange(ref _TransferStatusValue, value ? 1 : 0);
             }
         }
         #endregion
@@ -120,7 +118,7 @@ namespace DATACONNECTION
             SetPicturePanel(MEMORY_IMAGE_COUNT);
 
             pnlMain.Resize += new EventHandler(pnlMain_Resize);
-            this.Resize += new EventHandler(this.TabPageMemoryImage_Resize);
+            this.Resize += new EventHandler(this.TabPageCameraImage_Resize);
 
             btnDownload.Click += new EventHandler(this.btnDownload_Click);
             this.btnDownload.Text = FsmText.BUTTON_IMAGE_DOWNLOAD;
@@ -220,40 +218,40 @@ namespace DATACONNECTION
         }
 
         /// <summary>
-        /// Runs on the UI thread. pi indexes both pnlSub and imageNo, and the label shows the
+        /// Runs on the UI thread. panelIndex indexes both pnlSub and imageNo, and the label shows the
         /// one-based number.
         /// </summary>
-        private void InvokePnlSubSet(int pi, string info, Bitmap bmX, Bitmap bmY)
+        private void InvokePnlSubSet(int panelIndex, string info, Bitmap bmX, Bitmap bmY)
         {
-            this.pnlSub[pi].lblNo.Text = "No " + (this.imageNo[pi] + 1).ToString();
+            this.pnlSub[panelIndex].lblNo.Text = "No " + (this.imageNo[panelIndex] + 1).ToString();
             // If either view is missing, the "No Image" label is shown and the time stamp and
             // error list are left empty.
             if (bmX == null || bmY == null)
             {
-                this.pnlSub[pi].lblNoImage.Visible = true;
+                this.pnlSub[panelIndex].lblNoImage.Visible = true;
                 return;
             }
-            string[] cnt;
+            string[] errorCodes;
             // info is "key=stamp" optionally followed by "|key=code,code,..."; only the parts
             // after '=' are used.
-            string[] temp = info.Split('|');
-            string day = temp[0].Split('=')[1];
-            if (temp.Length == 2)
+            string[] infoParts = info.Split('|');
+            string timeStamp = infoParts[0].Split('=')[1];
+            if (infoParts.Length == 2)
             {
-                cnt = temp[1].Split('=');
-                cnt = cnt[1].Split(',');
-                for (uint i = 0; i < cnt.Length; i++)
+                errorCodes = infoParts[1].Split('=');
+                errorCodes = errorCodes[1].Split(',');
+                for (uint i = 0; i < errorCodes.Length; i++)
                 {
-                    this.pnlSub[pi].lsbErr.Items.Add(cnt[i]);
+                    this.pnlSub[panelIndex].lsbErr.Items.Add(errorCodes[i]);
                 }
             }
 
             // The stamp must have at least 14 digits, yyyyMMddHHmmss, which are shown as
             // "yyyy.MM.dd  HH:mm:ss".
-            this.pnlSub[pi].lblDay.Text = day.Substring(0, 4) + "." + day.Substring(4, 2) + "." + day.Substring(6, 2)
-                + "  " + day.Substring(8, 2) + ":" + day.Substring(10, 2) + ":" + day.Substring(12, 2);
-            this.pnlSub[pi].pbX.Image = bmX;
-            this.pnlSub[pi].pbY.Image = bmY;
+            this.pnlSub[panelIndex].lblDay.Text = timeStamp.Substring(0, 4) + "." + timeStamp.Substring(4, 2) + "." + timeStamp.Substring(6, 2)
+                + "  " + timeStamp.Substring(8, 2) + ":" + timeStamp.Substring(10, 2) + ":" + timeStamp.Substring(12, 2);
+            this.pnlSub[panelIndex].pbX.Image = bmX;
+            this.pnlSub[panelIndex].pbY.Image = bmY;
 
         }
 
@@ -318,34 +316,34 @@ namespace DATACONNECTION
                 }
             }
 
-            string[] paras = inp.Split(',');
-            Array.Resize(ref pSt, paras.Length);
-            Array.Resize(ref pEn, paras.Length);
-            string[] num;
+            string[] parts = inp.Split(',');
+            Array.Resize(ref pSt, parts.Length);
+            Array.Resize(ref pEn, parts.Length);
+            string[] range;
 
-            for (int j = 0; j < paras.Length; j++)
+            for (int j = 0; j < parts.Length; j++)
             {
                 //空欄はエラー
-                if (paras[j] == "")
+                if (parts[j] == "")
                 {
                     errMsg = FsmText.ERROR_INPUT;
                 }
                 else
                 {
                     //'-'でスプリット
-                    num = paras[j].Split('-');
+                    range = parts[j].Split('-');
                     // A range "a-b" needs both ends numeric (within int), 1 <= a <= b <= _MaxEndNumber. "-5"
                     // and "1--2" fail because they split into an empty end or three parts.
-                    if (num.Length == 2)
+                    if (range.Length == 2)
                     {
-                        if (!int.TryParse(num[0], out dNumTest) || !int.TryParse(num[1], out dNumTest))
+                        if (!int.TryParse(range[0], out dNumTest) || !int.TryParse(range[1], out dNumTest))
                         {
                             errMsg = FsmText.ERROR_INPUT;
                         }
                         else
                         {
-                            pSt[j] = int.Parse(num[0]);
-                            pEn[j] = int.Parse(num[1]);
+                            pSt[j] = int.Parse(range[0]);
+                            pEn[j] = int.Parse(range[1]);
                             //開始番号が終了番号より大きくないかチェック
                             if (pSt[j] > pEn[j] || 1 > pSt[j] || pEn[j] > this._MaxEndNumber)
                             {
@@ -354,11 +352,11 @@ namespace DATACONNECTION
 
                         }
                     }
-                    else if (num.Length == 1)
+                    else if (range.Length == 1)
                     {
                         // A number too long for an int leaves 0, which the range check refuses.
-                        int.TryParse(num[0], out pSt[j]);
-                        int.TryParse(num[0], out pEn[j]);
+                        int.TryParse(range[0], out pSt[j]);
+                        int.TryParse(range[0], out pEn[j]);
                         //番号が範囲内かチェック
                         if (1 > pSt[j] || pEn[j] > this._MaxEndNumber)
                         {
@@ -456,7 +454,7 @@ namespace DATACONNECTION
         {
             // The delegate is created once but reads the captured i, info, bmX and bmY when it
             // runs. Invoke waits for the UI thread, so each call shows the current image.
-            SetControl set = null;
+            SetControl showImage = null;
             int i;
             string info;
             string cmd;
@@ -464,7 +462,6 @@ namespace DATACONNECTION
             Bitmap bmX, bmY;
             for (i = 0; i < imageNo.Length; i++)
             {
-                info = null;
                 bmX = null;
                 bmY = null;
                 // Device numbers are one-based, so index 2 requests "=SIMGINF-3".
@@ -488,15 +485,15 @@ namespace DATACONNECTION
                     MemoryStream ms = new MemoryStream(recvByte);
                     bmY = new Bitmap(ms);
                 }
-                if (set == null)
+                if (showImage == null)
                 {
-                    set = delegate {
+                    showImage = delegate {
                         InvokePnlSubSet(i, info, bmX, bmY);
                         return;
                     };
                 }
 
-                this.Invoke(set);
+                this.Invoke(showImage);
                 // Progress is scaled to 0..MEMORY_IMAGE_COUNT. For example, with 5 images, i = 2
                 // reports 100*2/5 = 40.
                 this.Invoke(progressUpdate, MEMORY_IMAGE_COUNT * i / imageNo.Length);
@@ -531,7 +528,6 @@ namespace DATACONNECTION
         /// </summary>
         private void pnlMain_Resize(object sender, EventArgs e)
         {
-            Size size = this.pnlMain.Size;
             Size picturePanelSize = this.pnlPicture.Size;
 
             // Height follows the tab itself, not pnlMain, leaving 80 px for the input row and the
@@ -543,9 +539,9 @@ namespace DATACONNECTION
         }
 
         /// <summary>
-        /// TabPageMemoryImageのサイズ变更時のイベント処理
+        /// TabPageCameraImageのサイズ变更時のイベント処理
         /// </summary>
-        private void TabPageMemoryImage_Resize(object sender, EventArgs e)
+        private void TabPageCameraImage_Resize(object sender, EventArgs e)
         {
             Size parentsize = this.Size;
             parentsize.Width = parentsize.Width - 16;
@@ -748,14 +744,14 @@ namespace DATACONNECTION
         /// <summary>
         /// パネルのコントロールを追加する
         /// </summary>
-        /// <param name="index">追加する数</param>
-        private void IniPicturePanel(int index)
+        /// <param name="count">追加する数</param>
+        private void IniPicturePanel(int count)
         {
-            // Panels come from the pool built in the constructor, so index must not exceed
+            // Panels come from the pool built in the constructor, so count must not exceed
             // MEMORY_IMAGE_COUNT.
             this.pnlPicture.Controls.Clear();
 
-            for (int i = 0; i < index; i++)
+            for (int i = 0; i < count; i++)
             {
                 this.pnlPicture.Controls.Add(this.pnlSub[i]);
                 // The previous download's bitmaps are released once no box shows them.
@@ -778,12 +774,12 @@ namespace DATACONNECTION
         /// <summary>
         /// パネルのコントロールを作成する
         /// </summary>
-        /// <param name="index">作成する数</param>
-        private void SetPicturePanel(int index)
+        /// <param name="count">作成する数</param>
+        private void SetPicturePanel(int count)
         {
             // The whole pool is built once; downloads only reattach and reset the first panels.
-            this.pnlSub = new PicturePanel[index];
-            for (int i = 0; i < index; i++)
+            this.pnlSub = new PicturePanel[count];
+            for (int i = 0; i < count; i++)
             {
                 this.pnlSub[i] = new PicturePanel();
                 pnlSub[i].SuspendLayout();
