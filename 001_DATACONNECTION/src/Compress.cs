@@ -37,7 +37,7 @@ namespace DATACONNECTION
                 int pBufferSize = pIBuffer.Length;
                 pOBuffer = new byte[pBufferSize];
 
-                int count = (int)decimal.Truncate((decimal)(pBufferSize / pPattern)); //　１行分の文字数  		
+                int count = pBufferSize / pPattern; //　１行分の文字数  		
                 int mod = pBufferSize % pPattern; //　最後のぶり数  
 
                 if (pShuffle == true)
@@ -120,18 +120,18 @@ namespace DATACONNECTION
         {
             try
             {
-                byte[] buffer2 = new byte[decompressBuffer.Length];
-                MemoryStream stream = new MemoryStream(byteArray);
-                System.IO.Compression.GZipStream stream2 = new System.IO.Compression.GZipStream(stream, System.IO.Compression.CompressionMode.Decompress);
+                byte[] outputBuffer = new byte[decompressBuffer.Length];
+                MemoryStream compressedStream = new MemoryStream(byteArray);
+                System.IO.Compression.GZipStream gzipStream = new System.IO.Compression.GZipStream(compressedStream, System.IO.Compression.CompressionMode.Decompress);
                 // Read may return less than there is, so it is called until the stream ends.
                 int count = 0, read;
-                while (count < buffer2.Length && (read = stream2.Read(buffer2, count, buffer2.Length - count)) > 0)
+                while (count < outputBuffer.Length && (read = gzipStream.Read(outputBuffer, count, outputBuffer.Length - count)) > 0)
                 {
                     count += read;
                 }
-                stream2.Close();
+                gzipStream.Close();
                 decompressBuffer = new byte[count];
-                Array.Copy(buffer2, 0, decompressBuffer, 0, count);
+                Array.Copy(outputBuffer, 0, decompressBuffer, 0, count);
                 return false;
             }
             catch

@@ -49,7 +49,6 @@ namespace DATACONNECTION
             {
                 return null;
             }
-            string dir = Path.GetDirectoryName(openFileDialog.FileName);
             return openFileDialog.FileName;
         }
 
@@ -76,7 +75,6 @@ namespace DATACONNECTION
             {
                 return null;
             }
-            string dir = Path.GetDirectoryName(saveFileDialog.FileName);
             return saveFileDialog.FileName;
         }
 
@@ -95,7 +93,7 @@ namespace DATACONNECTION
                 return null;
             }
             // The image is also put on the clipboard, which replaces whatever the user had on the
-            // clipboard; a copy is saved, as Mono's clipboard gives no image back.
+            // clipboard; a copy of the image is saved as a JPEG file.
             Clipboard.SetImage(saveImage);
             pictureBox1.Image = new Bitmap(saveImage);
             pictureBox1.Image.Save(saveFileDialog1.FileName, System.Drawing.Imaging.ImageFormat.Jpeg);

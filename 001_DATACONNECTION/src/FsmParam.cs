@@ -76,38 +76,38 @@ namespace DATACONNECTION
 		/// requested order; any other order fails.
 		/// </summary>
 		public static bool GetInformation() {
-			string result;
-			string[] temp;
+			string response;
+			string[] fields;
 			// Resets the USB link before the first query so a stale connection does not answer.
 			FsmUSBComm.ResetConnection();
-			result = FsmUSBComm.SendTextAndReceiveText("=INF|MODELNAME|FIRMVER|SERNUM|LICENSEDAREA", 1000);
-			if (result == null || result.Equals("")) {
+			response = FsmUSBComm.SendTextAndReceiveText("=INF|MODELNAME|FIRMVER|SERNUM|LICENSEDAREA", 1000);
+			if (response == null || response.Equals("")) {
 				return true;
 			}
 			
-			temp = result.Split('|');
-			if (temp[0] != "=INF") {
+			fields = response.Split('|');
+			if (fields[0] != "=INF") {
 				return true;
 			}
 			// A reply with fewer than five fields throws IndexOutOfRangeException rather than
 			// returning true.
-			if (temp[1].Split('=')[0] == "MODELNAME"){
-				modelName_ = temp[1].Split('=')[1];
+			if (fields[1].Split('=')[0] == "MODELNAME"){
+				modelName_ = fields[1].Split('=')[1];
 			} else {
 				return true;
 			}
-			if (temp[2].Split('=')[0] == "FIRMVER") {
-				firmVersion_ = temp[2].Split('=')[1];
+			if (fields[2].Split('=')[0] == "FIRMVER") {
+				firmVersion_ = fields[2].Split('=')[1];
 			} else {
 				return true;
 			}
-			if (temp[3].Split('=')[0] == "SERNUM") {
-				serialNum_ = temp[3].Split('=')[1];
+			if (fields[3].Split('=')[0] == "SERNUM") {
+				serialNum_ = fields[3].Split('=')[1];
 			} else {
 				return true;
 			}
-			if (temp[4].Split('=')[0] == "LICENSEDAREA") {
-				locale_ = temp[4].Split('=')[1];
+			if (fields[4].Split('=')[0] == "LICENSEDAREA") {
+				locale_ = fields[4].Split('=')[1];
 			} else {
 				return true;
 			}
@@ -159,9 +159,9 @@ namespace DATACONNECTION
 			if ((SecretBytBuf == null) || (FluidBytBuf == null) || 
 				(LensCompXMBytBuf == null) || (LensCompXLBytBuf == null) || (LensCompXHBytBuf == null) ||
 				(LensCompYMBytBuf == null) || (LensCompYLBytBuf == null) || (LensCompYHBytBuf == null) ||
-				SecretBytBuf.Length != 1024 || FluidBytBuf.Length != 1024 ||
-				LensCompXMBytBuf.Length != 10240 || LensCompXLBytBuf.Length != 10240 || LensCompXHBytBuf.Length != 10240 ||
-				LensCompYMBytBuf.Length != 10240 || LensCompYLBytBuf.Length != 10240 || LensCompYHBytBuf.Length != 10240)
+				SecretBytBuf.Length != FsmConst.DATA_SIZE_SECRET || FluidBytBuf.Length != FsmConst.DATA_SIZE_FLUID ||
+				LensCompXMBytBuf.Length != FsmConst.DATA_SIZE_LENS_COMP || LensCompXLBytBuf.Length != FsmConst.DATA_SIZE_LENS_COMP || LensCompXHBytBuf.Length != FsmConst.DATA_SIZE_LENS_COMP ||
+				LensCompYMBytBuf.Length != FsmConst.DATA_SIZE_LENS_COMP || LensCompYLBytBuf.Length != FsmConst.DATA_SIZE_LENS_COMP || LensCompYHBytBuf.Length != FsmConst.DATA_SIZE_LENS_COMP)
 			{
 				// ★コンフィグサイズエラー
 				return false;
@@ -232,23 +232,23 @@ namespace DATACONNECTION
 		/// advances only when both succeed.
 		/// </summary>
 		public static void UpdateInitialValuesFromSplicer(string modelName) {
-			bool isDefinitionEmpty = false;
+			bool failed = false;
 			switch (modelName) {
 				case "12S":
-					if((parametersTable12S["SPL"] as ParameterCollection).UpdateInitialValue()) isDefinitionEmpty = true;
-					if(!isDefinitionEmpty){
-						if((parametersTable12S["HEAT"] as ParameterCollection).UpdateInitialValue()) isDefinitionEmpty = true;
+					if((parametersTable12S["SPL"] as ParameterCollection).UpdateInitialValue()) failed = true;
+					if(!failed){
+						if((parametersTable12S["HEAT"] as ParameterCollection).UpdateInitialValue()) failed = true;
 					}
-					if(!isDefinitionEmpty) {
+					if(!failed) {
 						parameterVersionOf12S_ = VersionManager.currentFirmwareVersion;
 					}
 					break;
 				case "12R":
-					if((parametersTable12R["SPL"] as ParameterCollection).UpdateInitialValue()) isDefinitionEmpty = true;
-					if(!isDefinitionEmpty){
-						if((parametersTable12R["HEAT"] as ParameterCollection).UpdateInitialValue()) isDefinitionEmpty = true;
+					if((parametersTable12R["SPL"] as ParameterCollection).UpdateInitialValue()) failed = true;
+					if(!failed){
+						if((parametersTable12R["HEAT"] as ParameterCollection).UpdateInitialValue()) failed = true;
 					}
-					if(!isDefinitionEmpty) {
+					if(!failed) {
 						parameterVersionOf12R_ = VersionManager.currentFirmwareVersion;
 					}
 					break;
@@ -257,7 +257,7 @@ namespace DATACONNECTION
 			}
 			// After any failure the file is reloaded, discarding the partly updated defaults; on
 			// success they are written back.
-			if (isDefinitionEmpty) {
+			if (failed) {
 				DefineAllParametersFromFile();
 			} else {
 				ExportXML();

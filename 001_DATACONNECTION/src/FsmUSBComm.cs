@@ -99,12 +99,10 @@ namespace DATACONNECTION
         {
             get
             {
-                bool isReady_return = false;
                 lock (readyLock)
                 {
-                    isReady_return = isReady_;
+                    return isReady_;
                 }
-                return isReady_return;
             }
             set
             {
@@ -215,7 +213,7 @@ namespace DATACONNECTION
         /// </summary>
         private static bool CheckUpgradeMode()
         {
-            if (SendPcugCommand(0))
+            if (SendPcugCommand(FsmPCUGConst.COMMAND_UPGRADE_MODE))
             {
                 // The clear only runs when the send fails, so a failed probe leaves no partial
                 // data behind.
@@ -233,7 +231,7 @@ namespace DATACONNECTION
                 return false;
             }
 
-            string firmwareVersion = RequestInformationOnUpgradeMode(36);
+            string firmwareVersion = RequestInformationOnUpgradeMode(FsmPCUGConst.COMMAND_FOR_VERSION);
             VersionManager.SetCurrentFirmwareVersion(firmwareVersion);
 
             return true;
@@ -286,8 +284,8 @@ namespace DATACONNECTION
             ResetConnection();
             if (isUpgradeMode)
             {
-                string modelName = RequestInformationOnUpgradeMode(35);
-                string version = RequestInformationOnUpgradeMode(36);
+                string modelName = RequestInformationOnUpgradeMode(FsmPCUGConst.COMMAND_FOR_MODELNAME);
+                string version = RequestInformationOnUpgradeMode(FsmPCUGConst.COMMAND_FOR_VERSION);
                 if (modelName == null || version == null)
                 {
                     splicerInformation = null;
@@ -314,7 +312,7 @@ namespace DATACONNECTION
                 return null;
             }
             byte[] responseBytes;
-            if (ReceiveFixedBinary(out responseBytes, 16))
+            if (ReceiveFixedBinary(out responseBytes, FsmPCUGConst.INFORMATION_LENGTH))
             {
                 return null;
             }
@@ -339,29 +337,29 @@ namespace DATACONNECTION
                 return null;
             }
 
-            string[] resentInformation = response.Split(new char[] { '|' });
-            if (!resentInformation[0].Equals("=INF"))
+            string[] responseFields = response.Split(new char[] { '|' });
+            if (!responseFields[0].Equals("=INF"))
             {
                 return null;
             }
 
             // For example, 4 parameters need exactly 5 fields; any other count is treated as a
             // failed reply.
-            if (!resentInformation.Length.Equals(parameters.Length + 1))
+            if (!responseFields.Length.Equals(parameters.Length + 1))
             {
                 return null;
             }
 
-            ArrayList array = new ArrayList();
+            ArrayList values = new ArrayList();
 
             for (int i = 0; i < parameters.Length; i++)
             {
                 // Each field is matched to its request by position, and the "NAME=" prefix is
                 // stripped from it.
-                array.Add(resentInformation[i + 1].Replace(parameters[i] + "=", ""));
+                values.Add(responseFields[i + 1].Replace(parameters[i] + "=", ""));
             }
 
-            return (string[])array.ToArray(typeof(string));
+            return (string[])values.ToArray(typeof(string));
         }
         private static object keyObject_;
         private static void ResetPipe()
@@ -455,7 +453,7 @@ namespace DATACONNECTION
         /// </summary>
         public static bool SendPcugCommand(byte command, int sector = 0, int timeout = USB_DEFAULT_TIMEOUT)
         {
-            byte[] pcugCommand = new byte[8];
+            byte[] pcugCommand = new byte[FsmPCUGConst.COMMAND_LENGTH];
 
             pcugCommand[1] = command;
             pcugCommand[3] = (byte)sector;
@@ -604,13 +602,10 @@ namespace DATACONNECTION
 
         public static bool SendCommandAndSendBinary(string command, byte[] binary, int timeout)
         {
-            bool result;
             lock (UsbLock)
             {
-                result = UsbServer_.CommandAndSendBinary(command, ref binary, binary.Length, timeout); ;
+                return UsbServer_.CommandAndSendBinary(command, ref binary, binary.Length, timeout);
             }
-
-            return result;
         }
 
         public struct ResponseCodes

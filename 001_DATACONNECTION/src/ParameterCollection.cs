@@ -80,13 +80,13 @@ namespace DATACONNECTION
 		public void ParseXML(XmlElement paramClassElement) {
 			string identifier;
 			int index;
-			XmlNodeList childs = paramClassElement.GetElementsByTagName("Parameter");
+			XmlNodeList parameterElements = paramClassElement.GetElementsByTagName("Parameter");
 			// The array is sized by element count and filled by each element's Index attribute, so
 			// indexes must run 0..Count-1 with no gaps or repeats; a gap leaves a null slot and an
 			// out-of-range index throws.
-			parameters_ = new ParameterItem[childs.Count];
+			parameters_ = new ParameterItem[parameterElements.Count];
 			
-			foreach (XmlElement paramElement in childs) {
+			foreach (XmlElement paramElement in parameterElements) {
 				identifier = paramElement.Attributes["Identifier"].Value;
 				index = Int32.Parse( paramElement.Attributes["Index"].Value );
 				parameters[index] = new ParameterItem(new ParameterDefinition(identifier, paramElement));
@@ -154,19 +154,19 @@ namespace DATACONNECTION
 			if (modeParameter == null) {
 				return true;
 			}
-			string[] fiberTypes = modeParameter.definition.GetValueListEnglish("MODE_DEFAULT");
-			foreach (string fiberType in fiberTypes) {
-				if (fiberType == "BLANK") {
+			string[] modes = modeParameter.definition.GetValueListEnglish("MODE_DEFAULT");
+			foreach (string mode in modes) {
+				if (mode == "BLANK") {
 					continue;
 				}
 				// On model 12R, fiber types starting with MM are skipped for the JAPAN locale and
 				// types starting with GI for every other locale.
 				if (modelName_ == "12R" && targetIdentifier == "FIBERTYPE") {
 					if (FsmParam.locale == "JAPAN") {
-						if (fiberType.IndexOf("MM") == 0) {
+						if (mode.IndexOf("MM") == 0) {
 							continue;
 						}
-					} else if (fiberType.IndexOf("GI") == 0) {
+					} else if (mode.IndexOf("GI") == 0) {
 						continue;
 					}
 				}
@@ -175,40 +175,40 @@ namespace DATACONNECTION
 				if (identifier == "SPL") {
 					// Splits a trailing one or two digits off with a hyphen, e.g. "SM1" becomes
 					// "SM-1" and "SM12" "SM-12".
-					command += Regex.Replace(fiberType, @"(.*?)(\d{1,2})$", "$1-$2");
+					command += Regex.Replace(mode, @"(.*?)(\d{1,2})$", "$1-$2");
 				}
 				if (identifier == "HEAT") {
 					// Upper-cases the unit after up to three digits, e.g. "40mm" becomes "40MM".
-					command +=Regex.Replace(fiberType, "([0-9]{1,3})mm", "$1MM");
+					command +=Regex.Replace(mode, "([0-9]{1,3})mm", "$1MM");
 				}
-				string result = FsmUSBComm.SendTextAndReceiveText(command, 5000);
+				string reply = FsmUSBComm.SendTextAndReceiveText(command, 5000);
 				// A single empty reply aborts the whole refresh, leaving defaults of earlier modes
 				// already changed.
-				if (result == null || result == "") {
+				if (reply == null || reply == "") {
 					return true;
 				}
-				foreach (string setting in result.Split('|'))
+				foreach (string setting in reply.Split('|'))
 				{
 					if( setting.IndexOf('=') >= 0 ){
-						string[] temp = setting.Split('=');
-						string identifier = temp[0].Trim();
-						string value = temp[1].Trim();
+						string[] keyAndValue = setting.Split('=');
+						string replyIdentifier = keyAndValue[0].Trim();
+						string value = keyAndValue[1].Trim();
 						// The mode keys themselves are echoed in the reply and must not be stored
 						// as defaults.
-						if (identifier == "FIBERTYPE" || identifier == "SLEEVETYPE") {
+						if (replyIdentifier == "FIBERTYPE" || replyIdentifier == "SLEEVETYPE") {
 							continue;
 						}
 						// Rejoins the parts after the first '=', so "A=x=y" keeps the value "x=y".
-						if (temp.Length > 2) {
-							for(int i=2;i<temp.Length;i++) {
-								value += "=" + temp[i];
+						if (keyAndValue.Length > 2) {
+							for(int i=2;i<keyAndValue.Length;i++) {
+								value += "=" + keyAndValue[i];
 							}
 						}
 						for(int i=0;i<this.Count;i++) {
 							// Identifiers from the device are matched case-insensitively against
 							// upper-case definition identifiers.
-							if(parameters[i].definition.identifier == identifier.ToUpper()){
-								parameters[i].definition.UpdateIntialValue(fiberType, value);
+							if(parameters[i].definition.identifier == replyIdentifier.ToUpper()){
+								parameters[i].definition.UpdateIntialValue(mode, value);
 							}
 						}
 					}
@@ -242,16 +242,16 @@ namespace DATACONNECTION
 			foreach (string line in strValue.Split('|'))
 			{
 				if( line.IndexOf('=') >= 0 ){
-					string[] temp = line.Split('=');
-					string identifier = temp[0].Trim();
-					string value = temp[1];
-					if (temp.Length > 2) {
-						for(int i=2;i<temp.Length;i++) {
-							value += "=" + temp[i];
+					string[] keyAndValue = line.Split('=');
+					string replyIdentifier = keyAndValue[0].Trim();
+					string value = keyAndValue[1];
+					if (keyAndValue.Length > 2) {
+						for(int i=2;i<keyAndValue.Length;i++) {
+							value += "=" + keyAndValue[i];
 						}
 					}
 					for(int i=0;i<this.Count;i++) {
-						if(parameters[i].definition.identifier == identifier.ToUpper()){
+						if(parameters[i].definition.identifier == replyIdentifier.ToUpper()){
 							parameters[i].value = value.Trim();
 						}
 					}

@@ -112,8 +112,8 @@ namespace DATACONNECTION
         public bool LoadMotFile(string fileName)
         {
             ChangeStatus("Loading File ...", null);
-            // Judging by its use in CreateWriteRomData, EnableROMBuffer(true) must run before
-            // parsing so that WriteROMData has a buffer to fill.
+            // EnableROMBuffer(true) must run before parsing so that WriteROMData has a buffer
+            // to fill.
             EnableROMBuffer(true);
 
             ArrayList ROMDataLines = new ArrayList();
@@ -252,9 +252,9 @@ namespace DATACONNECTION
                     // The count byte and every following byte, checksum included, must add up to
                     // 0xFF in a wrapping byte. For example, with count 0x03, address 0x0000 and
                     // checksum 0xFC: 3 + 0 + 0 + 0xFC = 0xFF.
-                    for (int lineChecksumEachCount = 0; lineChecksumEachCount < lineLength; lineChecksumEachCount++)
+                    for (int byteIndex = 0; byteIndex < lineLength; byteIndex++)
                     {
-                        checksum += byte.Parse(lineString.Substring(lineChecksumEachCount * 2 + 2, 2), NumberStyles.HexNumber);
+                        checksum += byte.Parse(lineString.Substring(byteIndex * 2 + 2, 2), NumberStyles.HexNumber);
                     }
                 }
                 catch (Exception ex) when (ex is FormatException || ex is ArgumentOutOfRangeException)
@@ -279,8 +279,8 @@ namespace DATACONNECTION
                     // Addresses are taken relative to base 0x07000000, and only the 4 MB window
                     // 0x000000 to 0x3FFFFF is stored. Below the base, the uint wraps to a large
                     // value and the record is ignored.
-                    uint offset = address - 0x07000000;
-                    if (offset <= 0x003FFFFF)
+                    uint offset = address - FsmPCUGConst.ADDRESS_OFFSET;
+                    if (offset <= FsmPCUGConst.ADDRESS_ROM_END)
                     {
                         for (int dataIndex = 0; dataIndex < writeData.Length / 2; dataIndex++)
                         {
@@ -291,8 +291,8 @@ namespace DATACONNECTION
             }
 
             // The model name and version are read from fixed offsets inside the image.
-            newMotFirmware.modelName = ByteToModelName(WriteROMData, 0x003AFFD0);
-            newMotFirmware.version = ByteToVersion(WriteROMData, 0x003AFFE0);
+            newMotFirmware.modelName = ByteToModelName(WriteROMData, FsmPCUGConst.ADDRESS_OF_MODEL);
+            newMotFirmware.version = ByteToVersion(WriteROMData, FsmPCUGConst.ADDRESS_OF_VERSION);
 
             newMotFirmware.checksum8bit = CalculateChecksum8bit(WriteROMData);
             newMotFirmware.checksum32bit = CalculateChecksum32bit(WriteROMData);
@@ -305,7 +305,7 @@ namespace DATACONNECTION
 
         public bool CheckUpgradeMode()
         {
-            if (FsmUSBComm.SendPcugCommand(0))
+            if (FsmUSBComm.SendPcugCommand(FsmPCUGConst.COMMAND_UPGRADE_MODE))
             {
                 errorMessage_ = "Upgrade Mode Error ( send ).";
                 return true;
@@ -333,7 +333,7 @@ namespace DATACONNECTION
                 return true;
             }
 
-            byte[] modelData = GetInformation(35);
+            byte[] modelData = GetInformation(FsmPCUGConst.COMMAND_FOR_MODELNAME);
             if (modelData == null)
             {
                 return true;
@@ -341,7 +341,7 @@ namespace DATACONNECTION
 
             currentFirmware.modelName = ByteToModelName(modelData);
 
-            byte[] versionData = GetInformation(36);
+            byte[] versionData = GetInformation(FsmPCUGConst.COMMAND_FOR_VERSION);
             if (versionData == null)
             {
                 return true;
@@ -362,7 +362,7 @@ namespace DATACONNECTION
                 return null;
             }
 
-            if (FsmUSBComm.ReceiveFixedBinary(out information,16))
+            if (FsmUSBComm.ReceiveFixedBinary(out information,FsmPCUGConst.INFORMATION_LENGTH))
             {
                 errorMessage_ = "Information Error ( Receive ).";
                 return null;
@@ -385,11 +385,11 @@ namespace DATACONNECTION
                 return true;
             }
 
-            StartProgress( 0, 58, null);
+            StartProgress( FsmPCUGConst.SECTOR_PROGRAM_START, FsmPCUGConst.SECTOR_PROGRAM_END, null);
 
             // Sectors 0 to 58 inclusive make 59 sectors, and progress is reported on the same 0 to
             // 58 scale.
-            for (int i = 0; i <= 58; i++)
+            for (int i = FsmPCUGConst.SECTOR_PROGRAM_START; i <= FsmPCUGConst.SECTOR_PROGRAM_END; i++)
             {
                 ReportProgress( i );
                 if (FsmPCUGConst.GetSectorInformation(i, out currentSector_))
@@ -413,7 +413,7 @@ namespace DATACONNECTION
                 // A sector in 21 to 54 that is all 0xFF is skipped entirely. Every other sector is
                 // always erased and read back, and is written and verified only when it holds
                 // data.
-                if (!((21 <= i) && (i <= 54) && sectorBufferAllFF))
+                if (!((FsmPCUGConst.SECTOR_MESSAGE_START <= i) && (i <= FsmPCUGConst.SECTOR_MESSAGE_END) && sectorBufferAllFF))
                 {
                     ChangeStatus("Flash Erase",null);
                     if (EraseSector())
@@ -457,7 +457,7 @@ namespace DATACONNECTION
 
         private bool EraseSector()
         {
-            if (FsmUSBComm.SendPcugCommand(34,currentSector.sectorNumber))
+            if (FsmUSBComm.SendPcugCommand(FsmPCUGConst.COMMAND_ERASE,currentSector.sectorNumber))
             {
                 errorMessage_ = string.Format("Erase Error ( Send ): " + errorInformation);
                 return true;
@@ -483,7 +483,7 @@ namespace DATACONNECTION
         {
             // A write is a handshake: command 32 and its acknowledgment first, then the sector
             // data, then a second acknowledgment.
-            if (FsmUSBComm.SendPcugCommand(32, currentSector.sectorNumber))
+            if (FsmUSBComm.SendPcugCommand(FsmPCUGConst.COMMAND_WRITE, currentSector.sectorNumber))
             {
                 errorMessage_ = string.Format("Write Error ( Send ): " + errorInformation);
                 return true;
@@ -524,7 +524,7 @@ namespace DATACONNECTION
 
         private bool ReadSector()
         {
-            if (FsmUSBComm.SendPcugCommand(33, currentSector.sectorNumber))
+            if (FsmUSBComm.SendPcugCommand(FsmPCUGConst.COMMAND_READ, currentSector.sectorNumber))
             {
                 errorMessage_ = string.Format("Read Error ( Send ): " + errorInformation);
                 return true;
@@ -558,7 +558,7 @@ namespace DATACONNECTION
                 }
             }
 
-            if (FsmUSBComm.SendPcugCommand(48, currentSector.sectorNumber))
+            if (FsmUSBComm.SendPcugCommand(FsmPCUGConst.COMMAND_VERIFY_INTERNAL, currentSector.sectorNumber))
             {
                 errorMessage_ = string.Format("Internal Verify Error ( Send ): " + errorInformation);
                 return true;
@@ -588,7 +588,7 @@ namespace DATACONNECTION
 
             // The comparison covers the full 4 MB window, so both buffers need at least 0x400000
             // bytes.
-            for (uint i = 0; i <= 0x003FFFFF; i++)
+            for (uint i = 0; i <= FsmPCUGConst.ADDRESS_ROM_END; i++)
             {
                 if (WriteROMData[i] != ReadROMData[i])
                 {
@@ -602,7 +602,7 @@ namespace DATACONNECTION
 
         public bool RequestRestart()
         {
-            if (FsmUSBComm.SendPcugCommand(255))
+            if (FsmUSBComm.SendPcugCommand(FsmPCUGConst.COMMAND_RESTART))
             {
                 errorMessage_ = string.Format("Restart Error : " + errorInformation);
                 return true;
@@ -613,9 +613,9 @@ namespace DATACONNECTION
         #region functions
         private string CalculateChecksum8bit(byte[] ROMData)
         {
-            uint checksum = new uint();
+            uint checksum = 0;
             // A wrapping sum over the 4,194,304 bytes, shown as 8 hex digits.
-            for (uint i = 0; i <= 0x003FFFFF; i++)
+            for (uint i = 0; i <= FsmPCUGConst.ADDRESS_ROM_END; i++)
             {
                 checksum += ROMData[i];
             }
@@ -624,7 +624,7 @@ namespace DATACONNECTION
 
         private string CalculateChecksum32bit(byte[] ROMdata)
         {
-            uint checksum = new uint();
+            uint checksum = 0;
             // The image is summed as big-endian 32-bit words, wrapping. The last word starts at
             // 0x3FFFFC.
             for (uint i = 0; i <= 0x003FFFFC; i += 4)
@@ -642,7 +642,7 @@ namespace DATACONNECTION
         {
             string nameString = "";
 
-            for (int i = 0; i < 16; i++)
+            for (int i = 0; i < FsmPCUGConst.INFORMATION_LENGTH; i++)
             {
                 // Reads a fixed 16 bytes and skips every NUL, so NULs between characters are
                 // dropped as well.
@@ -658,11 +658,11 @@ namespace DATACONNECTION
 
         public string ByteToVersion(byte[] byteArray, uint position = 0)
         {
-            string nameString = "";
+            string versionString = "";
 
             bool isVersionEndFound = false;
 
-            for (int i = 0; i < 16; i++)
+            for (int i = 0; i < FsmPCUGConst.INFORMATION_LENGTH; i++)
             {
                 char nameChar = (char)byteArray[i + position];
                 if (nameChar.Equals('\0'))
@@ -674,10 +674,10 @@ namespace DATACONNECTION
 
                 if (!isVersionEndFound)
                 {
-                    nameString += nameChar.ToString();
+                    versionString += nameChar.ToString();
                 }
             }
-            return nameString;
+            return versionString;
         }
 
         #endregion
@@ -693,8 +693,8 @@ namespace DATACONNECTION
             {
                 return;
             }
-            WriteROMData = new byte[0x00400000];
-            ReadROMData = new byte[0x00400000];
+            WriteROMData = new byte[FsmPCUGConst.ADDRESS_ROM_SIZE];
+            ReadROMData = new byte[FsmPCUGConst.ADDRESS_ROM_SIZE];
             for (int i = 0; i < WriteROMData.Length; i++)
             {
                 WriteROMData[i] = byte.MaxValue;
