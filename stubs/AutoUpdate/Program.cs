@@ -11,7 +11,7 @@ namespace AutoUpdate
     {
         static int Main(string[] args)
         {
-            Dictionary<string, string> keys = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
+            Dictionary<string, string> values = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
             string section = null;
             foreach (string line in File.ReadAllLines(args[0]))
             {
@@ -19,22 +19,22 @@ namespace AutoUpdate
                 if (text.StartsWith("[") && text.EndsWith("]"))
                     section = text.Substring(1, text.Length - 2);
                 else if (string.Equals(section, args[1], StringComparison.OrdinalIgnoreCase) && text.Contains("="))
-                    keys[text.Substring(0, text.IndexOf('=')).Trim()] = text.Substring(text.IndexOf('=') + 1).Trim();
+                    values[text.Substring(0, text.IndexOf('=')).Trim()] = text.Substring(text.IndexOf('=') + 1).Trim();
             }
 
-            string record = Key(keys, "State") == "AutoUpdate"
-                ? string.Format("update {0} ({1}) in {2} to version {3} from {4}{5}{6}", Key(keys, "ExecName"), Key(keys, "UtilCode"),
-                    Key(keys, "DirProg"), Key(keys, "Version"), Key(keys, "Server"), Key(keys, "DirRemote"), Key(keys, "DownInfo"))
+            string record = Value(values, "State") == "AutoUpdate"
+                ? string.Format("update {0} ({1}) in {2} to version {3} from {4}{5}{6}", Value(values, "ExecName"), Value(values, "UtilCode"),
+                    Value(values, "DirProg"), Value(values, "Version"), Value(values, "Server"), Value(values, "DirRemote"), Value(values, "DownInfo"))
                 : "nothing to do: no State=AutoUpdate in [" + args[1] + "]";
             string log = Path.Combine(Path.GetDirectoryName(Path.GetFullPath(args[0])), "AutoUpdate.log");
             File.AppendAllText(log, record + Environment.NewLine);
             return 0;
         }
 
-        static string Key(Dictionary<string, string> keys, string name)
+        static string Value(Dictionary<string, string> values, string name)
         {
             string value;
-            return keys.TryGetValue(name, out value) ? value : "";
+            return values.TryGetValue(name, out value) ? value : "";
         }
     }
 }

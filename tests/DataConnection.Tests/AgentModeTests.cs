@@ -83,7 +83,7 @@ namespace DATACONNECTION.Tests
 
         internal static string[] SettingTabs(FormMain main)
         {
-            TabControl tabs = (TabControl)Field<TabControl>(main, "tabControl_").TabPages[1].Controls[0].Controls.OfType<TabControl>().First();
+            TabControl tabs = Field<TabControl>(main, "tabControl_").TabPages[1].Controls[0].Controls.OfType<TabControl>().First();
             return tabs.TabPages.Cast<TabPage>().Select(page => page.Text).ToArray();
         }
     }

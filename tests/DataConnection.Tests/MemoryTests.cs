@@ -24,9 +24,9 @@ namespace DATACONNECTION.Tests
         }
 
         // The splicer of the given data file plugged in, and the program ready for it.
-        internal static void Plug(string data)
+        internal static void Plug(string dataFile)
         {
-            File.WriteAllText("splicer.plugged", data);
+            File.WriteAllText("splicer.plugged", dataFile);
             Assert.True(TestHost.WaitFor(() => FsmUSBComm.isReady, 30000));
         }
 
@@ -57,11 +57,11 @@ namespace DATACONNECTION.Tests
         [Theory]
         [InlineData("splicer.txt", 3, 2, "0.35 dB|Large Angle|Large Loss", "0.35 dB")]
         [InlineData("splicer-12r.txt", 8, 7, "4|0.01 dB|Large Loss", "0.01 dB")]
-        public void SpliceResultsDownloadARowARecordOrFiber(string data, int rows, int row, string cells, string red)
+        public void SpliceResultsDownloadARowARecordOrFiber(string dataFile, int rows, int row, string cells, string red)
         {
             TabPageParameter page = Page<TabPageParameter>(FsmText.TAB_CAPTION_SPLICE_RESULT);
             DataGridView grid = TestHost.Ui(() => Find<DataGridView>(page, g => true));
-            Plug(data);
+            Plug(dataFile);
             try
             {
                 TestHost.Ui(() => Find<Button>(page, b => b.Text == FsmText.BUTTON_DOWNLOAD_ALL_MEMORY).PerformClick());
