@@ -172,7 +172,7 @@ namespace DATACONNECTION
             int sentCount = 0;
             // Integer division gives 12, so the bar steps 12, 24 … 84 and then jumps to 100 after
             // the eighth table.
-            int progressStep = 100 / 8;
+            int progressStep = ConstantValue.PERCENT_100 / 8;
             // True means a send failed; it stays false only when every send returned false.
             e.Result = false;
 
